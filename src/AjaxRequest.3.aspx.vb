@@ -66,19 +66,4 @@ Partial Class PFAjaxRequest
     Private Shared Function ScriptArgument(ByVal value As String) As String
         Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value))
     End Function
-    ''' <summary>
-    ''' Escaping the search makes regex characters match literally; text outside the matches is
-    ''' HTML-encoded piece by piece.
-    ''' </summary>
-    Private Shared Function HighlightMatch(ByVal text As String, ByVal searchText As String) As String
-        Dim result As New System.Text.StringBuilder()
-        Dim lastIndex As Integer = 0
-        For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(searchText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            result.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex, m.Index - lastIndex)))
-            result.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(searchText)).Append("</span>")
-            lastIndex = m.Index + m.Length
-        Next
-        result.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex)))
-        Return result.ToString()
-    End Function
 End Class

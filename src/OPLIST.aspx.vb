@@ -442,13 +442,4 @@ Partial Class PFAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string before encoding. HtmlEncode
-    ''' in this framework also encodes the single quote, so the result can sit inside the
-    ''' single-quoted attributes used above.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 End Class

@@ -559,13 +559,4 @@ Partial Class PFAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Concatenating with String.Empty turns Nothing and DBNull into an empty string before
-    ''' encoding, so null columns print as blank cells. Values are HTML-encoded before they go into
-    ''' cells and into the single-quoted data attributes.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(String.Empty & value)
-    End Function
-
 End Class

@@ -23,11 +23,11 @@ Partial Class PFAjaxRequest
     ''' </summary>
     Private Sub FB_GetFeedBacks(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional ByVal Status As String = "All", Optional ByVal chkPending As String = "", Optional ByVal chkCompleted As String = "")
         Dim gf As New GenFunction
-        Dim objPatientSBLL As New Cylaza.Sysatro.CAS.Domain.PatientFeedBackBLL
-        Dim objOpDtlBLL As New Cylaza.Sysatro.CAS.Domain.OutPatientBLL
+        Dim objPatientSBLL As New Cylaza.Mediware.CAS.Domain.PatientFeedBackBLL
+        Dim objOpDtlBLL As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
         Dim objAppointmentBll As New AppointmentBLL
         Dim sb As New StringBuilder
-        Dim objSettings As Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        Dim objSettings As Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim currentdate As Date
         Dim dtToDate As Date
         Dim dtOutPatientDetails As DataTable
@@ -38,9 +38,9 @@ Partial Class PFAjaxRequest
         Dim pfbAttr As String = ""
         cnt = 0
 
-        objSettings = New Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        objSettings = New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objCRD As New HospitalSettingsDto
-        Dim objReference As New Cylaza.Sysatro.CAS.Domain.ReferenceBLL
+        Dim objReference As New Cylaza.Mediware.CAS.Domain.ReferenceBLL
         Dim objInvestigation As New InvestigationBLL
         Dim objDoctor As New DoctorBLL
 

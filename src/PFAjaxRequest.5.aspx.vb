@@ -156,10 +156,6 @@ Partial Public Class PFAjaxRequest
             fact.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " + ex.Message & " Exception Path : " + Current.Request.RawUrl, ex)
         End Try
     End Sub
-    Private Function HtmlText(ByVal value As Object) As String
-        ' Concatenating with "" turns Nothing or DBNull into an empty string before encoding.
-        Return Server.HtmlEncode("" & value)
-    End Function
     Private Sub RunScript(ByVal Script As String, Optional ByVal addScriptTag As Boolean = False)
         ' This flag does not add script tags. It wraps the script in a jQuery document-ready
         ' handler.

@@ -10,16 +10,6 @@ Partial Public Class PFAjaxRequest
     Implements System.Web.SessionState.IRequiresSessionState
 
     ''' <summary>
-    ''' JavaScript-encode first so quotes and backslashes cannot end the quoted script argument,
-    ''' then attribute-encode because the result sits inside a double-quoted onclick attribute. The
-    ''' browser undoes the attribute encoding before it runs the script, so the order must not be
-    ''' swapped.
-    ''' </summary>
-    Private Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
-
-    ''' <summary>
     ''' Each piece of text between matches and each match is HTML-encoded separately, so only the
     ''' span tags reach the page as markup. A match is shown in sWord's own casing, not the casing
     ''' in the text, e.g. typing "nag" in "Nagpur" shows "nagpur" with "nag" in red.

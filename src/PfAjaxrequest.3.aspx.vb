@@ -334,19 +334,5 @@ Partial Public Class PFAjaxRequest
 
     End Sub
 
-    Private Function HighlightMatch(ByVal sText As String, ByVal sWord As String) As String
-        Dim sb As New System.Text.StringBuilder
-        Dim iPos As Integer = 0
-        If Not String.IsNullOrEmpty(sWord) Then
-            For Each m As Match In Regex.Matches(sText, Regex.Escape(sWord), RegexOptions.IgnoreCase)
-                sb.Append(HttpUtility.HtmlEncode(sText.Substring(iPos, m.Index - iPos)))
-                sb.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
-                iPos = m.Index + m.Length
-            Next
-        End If
-        sb.Append(HttpUtility.HtmlEncode(sText.Substring(iPos)))
-        Return sb.ToString()
-    End Function
-
 
 End Class

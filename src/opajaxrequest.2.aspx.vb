@@ -103,24 +103,7 @@ Partial Class PFAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Matches searchVal literally and ignoring case. Each hit shows searchVal as typed, so it
-    ''' takes the typed casing: "General" with "gen" gives "&lt;span
-    ''' style='color:red'&gt;gen&lt;/span&gt;eral". An empty searchVal matches at every position,
-    ''' adding empty spans but keeping the text.
-    ''' </summary>
-    Private Shared Function HighlightMatch(ByVal text As String, ByVal searchVal As String) As String
-        Dim result As New StringBuilder()
-        Dim pos As Integer = 0
-        For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(searchVal), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            ' Each text piece is HTML-encoded on its own, so only the span tags reach the page as
-            ' markup.
-            result.Append(System.Web.HttpUtility.HtmlEncode(text.Substring(pos, m.Index - pos)))
-            result.Append("<span style='color:red'>").Append(System.Web.HttpUtility.HtmlEncode(searchVal)).Append("</span>")
-            ' Matches come in order without overlap, so pos never passes the next m.Index.
-            pos = m.Index + m.Length
-        Next
-        result.Append(System.Web.HttpUtility.HtmlEncode(text.Substring(pos)))
-        Return result.ToString()
-    End Function
+    Public Sub OP_RPProcedure(ByVal insslno As String, ByVal sccode As String, ByVal mhcode As String, ByVal oucode As String, ByVal seachval As String, ByVal billmode As String, ByVal from As String)
+        Throw New NotImplementedException()
+    End Sub
 End Class

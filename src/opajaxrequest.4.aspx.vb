@@ -22,7 +22,7 @@ Partial Public Class PFAjaxRequest
 #Region " OP Ajax Methods "
     Private Sub OP_GetPrDistrict(ByVal sWord As String)
         Dim objGen As New GenFunction
-        Dim objReg As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim objReg As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtDist As New DataTable
         Dim sbDist As StringBuilder = New StringBuilder
 
@@ -49,7 +49,7 @@ Partial Public Class PFAjaxRequest
     End Sub
     Private Sub OP_GetPrCity(ByVal sWord As String)
         Dim objGen As New GenFunction
-        Dim objReg As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim objReg As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtCity As New DataTable
         Dim sbCity As StringBuilder = New StringBuilder
 
@@ -76,7 +76,7 @@ Partial Public Class PFAjaxRequest
     End Sub
     Private Sub OP_GetPrState(ByVal sWord As String)
         Dim objGen As New GenFunction
-        Dim objSetBLL As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim dtState As New DataTable
         Dim sbState As StringBuilder = New StringBuilder
 
@@ -139,7 +139,7 @@ Partial Public Class PFAjaxRequest
     End Sub
     Private Sub GetMlctype(ByVal sWord As String)
         Dim objGen As New GenFunction
-        Dim objReg As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim objReg As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtMlc As New DataTable
         Dim sbMlc As StringBuilder = New StringBuilder
 
@@ -166,7 +166,7 @@ Partial Public Class PFAjaxRequest
     End Sub
     Private Sub GetRelations(ByVal sWord As String, ByVal SaCode As String, ByVal ctrl As String)
         Dim objGen As New GenFunction
-        Dim objReg As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim objReg As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtRel As New DataTable
         Dim sbRel As StringBuilder = New StringBuilder
 
@@ -194,7 +194,7 @@ Partial Public Class PFAjaxRequest
     End Sub
     Private Sub Reg_GetRegionDetails(ByVal sWord As String, ByVal sCtrl As String)
         Dim objGen As New GenFunction
-        Dim objReg As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim objReg As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtDist As New DataTable
         Dim sbDist As StringBuilder = New StringBuilder
         Dim colname As String
@@ -232,7 +232,7 @@ Partial Public Class PFAjaxRequest
     End Sub
     Private Sub GetDistrict(ByVal sWord As String)
         Dim objGen As New GenFunction
-        Dim objReg As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim objReg As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtDist As New DataTable
         Dim sbDist As StringBuilder = New StringBuilder
 
@@ -257,21 +257,6 @@ Partial Public Class PFAjaxRequest
         End Try
 
     End Sub
-
-    Private Shared Function HighlightMatch(ByVal sText As String, ByVal sWord As String) As String
-        If String.IsNullOrEmpty(sWord) Then
-            Return HttpUtility.HtmlEncode(sText)
-        End If
-        Dim sb As New StringBuilder
-        Dim pos As Integer = 0
-        For Each m As Match In Regex.Matches(sText, Regex.Escape(sWord), RegexOptions.IgnoreCase)
-            sb.Append(HttpUtility.HtmlEncode(sText.Substring(pos, m.Index - pos)))
-            sb.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
-            pos = m.Index + m.Length
-        Next
-        sb.Append(HttpUtility.HtmlEncode(sText.Substring(pos)))
-        Return sb.ToString()
-    End Function
 
 #End Region
 

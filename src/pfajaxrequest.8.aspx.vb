@@ -241,25 +241,6 @@ Partial Class PFAjaxRequest
         Return GenderDes
     End Function
 
-    Private Function JsArg(ByVal value As Object) As String
-        Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
-
-    Private Function HighlightWord(ByVal text As String, ByVal word As String) As String
-        If String.IsNullOrEmpty(word) Then
-            Return System.Web.HttpUtility.HtmlEncode(text)
-        End If
-        Dim sb As New StringBuilder
-        Dim last As Integer = 0
-        For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
-            sb.Append(System.Web.HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            sb.Append("<span style='color:red'>").Append(System.Web.HttpUtility.HtmlEncode(word)).Append("</span>")
-            last = m.Index + m.Length
-        Next
-        sb.Append(System.Web.HttpUtility.HtmlEncode(text.Substring(last)))
-        Return sb.ToString()
-    End Function
-
     Private Sub GetTaxes(ByVal sWord As String, ByVal ctrlId As String)
         Dim obj As New GenFunction
         Dim oHospitalBLL As New Cylaza.Mediware.CAS.Domain.HospitalBLL

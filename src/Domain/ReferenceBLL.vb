@@ -1,0 +1,4 @@
+Namespace Cylaza.Mediware.CAS.Domain
+    Public Class ReferenceBLL
+    End Class
+End Namespace

@@ -1,0 +1,28 @@
+Namespace Cylaza.Mediware.CAS.Domain
+    Public Class SettingsBLL
+
+        ''' <summary>The hospital settings row; HSC_APPOINTMENTMODE is T (token), S (time slot) or C (clinic).</summary>
+        Public Function GetHospitalSettings() As HospitalSettingsDto
+            Dim row As DataRow = DataAccess.GetDataTable("SELECT HSC_APPOINTMENTMODE, HSC_WEBIMAGEPATH, HSN_DECIMAL FROM HOSPITALSETTINGS").Rows(0)
+            Dim settings As New HospitalSettingsDto With {.WebImagePath = Convert.ToString(row("HSC_WEBIMAGEPATH")), .HospitalDecimal = CInt(row("HSN_DECIMAL"))}
+            Select Case Convert.ToString(row("HSC_APPOINTMENTMODE"))
+                Case "S" : settings.AppointmentMode = HospitalSettingsDto.AppointmentModes.TimeSlot
+                Case "C" : settings.AppointmentMode = HospitalSettingsDto.AppointmentModes.Clinic
+                Case Else : settings.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token
+            End Select
+            Return settings
+        End Function
+
+        Public Function GetTPA(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetState(ByVal sWord As String, ByVal status As String, ByVal stCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetNationality(ByVal sWord As String, ByVal status As String, ByVal ncCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,18 @@
+Public Class SessionTests
+    <Fact>
+    Public Sub WithoutSignInEveryReqTypeAnswersSessionExpired()
+        Dim anonymous As New Site
+        Assert.Equal("Session Expired.", anonymous.Page("GetTaxes", "sWord", "a"))
+        Assert.Equal("Session Expired.", anonymous.Fetch("/SignIn.aspx?UserCode=NOBODY").Replace("Unknown user.", "") & anonymous.Page("NoSuchReqType"))
+    End Sub
+
+    <Fact>
+    Public Sub SignedInUnknownReqTypeAnswersEmpty()
+        Assert.Equal("", Site.SignedIn().Page("NoSuchReqType"))
+    End Sub
+
+    <Fact>
+    Public Sub SetMHCodeAnswersEmpty()
+        Assert.Equal("", Site.SignedIn().Page("OP_SetMHCode", "MH_Code", "01", "CounterCode", "C1", "countername", "Main"))
+    End Sub
+End Class

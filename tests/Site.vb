@@ -1,0 +1,28 @@
+''' <summary>
+''' Calls the running page over HTTP as a browser does: one cookie jar a Site, so a sign-in holds for
+''' its later calls. The site is the one the test command starts (SITE_URL, default port 8081).
+''' </summary>
+Public Class Site
+    Public Shared ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8081")
+    Private ReadOnly client As New System.Net.Http.HttpClient(New System.Net.Http.HttpClientHandler With {.CookieContainer = New System.Net.CookieContainer()})
+
+    ''' <summary>A new browser session, signed in as the given user.</summary>
+    Public Shared Function SignedIn(Optional ByVal userCode As String = "ADMIN") As Site
+        Dim s As New Site
+        Assert.Equal("Signed in.", s.Fetch("/SignIn.aspx?UserCode=" & userCode))
+        Return s
+    End Function
+
+    ''' <summary>Calls the page with ReqType and the other name/value pairs as the query string.</summary>
+    Public Function Page(ByVal reqType As String, ByVal ParamArray nameValues() As String) As String
+        Dim query As String = "?ReqType=" & Uri.EscapeDataString(reqType)
+        For i As Integer = 0 To nameValues.Length - 2 Step 2
+            query &= "&" & nameValues(i) & "=" & Uri.EscapeDataString(nameValues(i + 1))
+        Next
+        Return Fetch("/OP/OPAjaxRequest.aspx" & query)
+    End Function
+
+    Public Function Fetch(ByVal path As String) As String
+        Return client.GetStringAsync(BaseUrl & path).Result
+    End Function
+End Class
