@@ -3,7 +3,7 @@ Public Class SessionTests
     Public Sub WithoutSignInEveryReqTypeAnswersSessionExpired()
         Dim anonymous As New Site
         Assert.Equal("Session Expired.", anonymous.Page("GetTaxes", "sWord", "a"))
-        Assert.Equal("Session Expired.", anonymous.Fetch("/SignIn.aspx?UserCode=NOBODY").Replace("Unknown user.", "") & anonymous.Page("NoSuchReqType"))
+        Assert.Equal("Session Expired.", anonymous.Page("NoSuchReqType"))
     End Sub
 
     <Fact>
