@@ -8,8 +8,13 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>First row the advance (AR_NO, ARD_DATE, ARN_AMOUNT, ARN_REFUND), then the bills settled from it (BILLTYPE, BILLNO, BILLDATE, OAC_AMOUNT).</summary>
         Public Function GetBillDetailsOfAdvance(ByVal arSlno As String, ByVal mhCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT 0 AS SORTNO, AR_NO, ARD_DATE, ARN_AMOUNT, ARN_REFUND, NULL AS BILLTYPE, NULL AS BILLNO, NULL AS BILLDATE, NULL AS OAC_AMOUNT " &
+                "FROM OPADVANCE WHERE AR_SLNO = @arSlno AND MH_CODE = @mhCode " &
+                "UNION ALL SELECT 1, NULL, NULL, NULL, NULL, OPADVANCESETTLE.OAC_BILLTYPE, OPADVANCESETTLE.OAC_BILLNO, OPADVANCESETTLE.OAD_BILLDATE, OPADVANCESETTLE.OAC_AMOUNT " &
+                "FROM OPADVANCESETTLE JOIN OPADVANCE ON OPADVANCE.AR_SLNO = OPADVANCESETTLE.AR_SLNO WHERE OPADVANCE.AR_SLNO = @arSlno AND OPADVANCE.MH_CODE = @mhCode " &
+                "ORDER BY SORTNO, BILLDATE", "@arSlno", arSlno, "@mhCode", mhCode)
         End Function
     End Class
 End Namespace

@@ -1,7 +1,14 @@
 Namespace Cylaza.Mediware.CAS.Domain
     Public Class PackagebookingBLL
+        ''' <summary>A day's package bookings of the hospital; PTC_NEWPATIENT is 'Y' for a booking without a patient number.</summary>
         Public Function get_packbookdata(ByVal hoCode As String, ByVal bookingDate As Date) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT PACKAGEBOOKING.PT_NO AS ptno, NVL(PATIENT.PTC_PTNAME, PACKAGEBOOKING.PBC_PTNAME) AS PTNAME, PORTALUSER.PUC_NAME AS P_USER, " &
+                "PACKAGEBOOKING.PBC_PORTALPACKAGE AS PORTALPACKAGE, PACKAGEMAST.PKC_DESC, PACKAGEMAST.PKN_AMOUNT, PACKAGEBOOKING.PBD_BOOKINGDATE, " &
+                "CASE WHEN PACKAGEBOOKING.PT_NO IS NULL THEN 'Y' ELSE 'N' END AS PTC_NEWPATIENT, PACKAGEBOOKING.PK_CODE, PACKAGEBOOKING.PUN_SLNO, PACKAGEBOOKING.PPN_MEMBERSLNO " &
+                "FROM PACKAGEBOOKING JOIN PACKAGEMAST ON PACKAGEMAST.PK_CODE = PACKAGEBOOKING.PK_CODE JOIN PORTALUSER ON PORTALUSER.PUN_SLNO = PACKAGEBOOKING.PUN_SLNO " &
+                "LEFT JOIN PATIENT ON PATIENT.PT_NO = PACKAGEBOOKING.PT_NO " &
+                "WHERE PACKAGEBOOKING.MH_CODE = @hoCode AND TRUNC(PACKAGEBOOKING.PBD_BOOKINGDATE) = @bookingDate ORDER BY PACKAGEBOOKING.PBD_BOOKINGDATE, PACKAGEBOOKING.PB_SLNO",
+                "@hoCode", hoCode, "@bookingDate", bookingDate.Date)
         End Function
     End Class
 End Namespace
