@@ -1,55 +1,97 @@
 Namespace Cylaza.Mediware.CAS.Domain
     Public Class RegistrationBLL
+        ''' <summary>The hospital's active consulting doctors whose name holds the word, of the department when one is given.</summary>
         Public Function GetDoctorsForConsulting(ByVal mhCode As String, ByVal sWord As String, ByVal dpCode As String, ByVal from As String) As DataTable
-            Throw New NotImplementedException()
+            Dim sql As String = "SELECT D.DOC_NAME, D.DO_CODE, D.DON_REGFEE AS docregfee, P.DPC_DESC AS dpc_desc, D.DP_CODE, P.DPC_PTNOSTARTCHAR" & _
+                " FROM DOCTOR D JOIN DOCTOR_MULTI M ON M.DO_CODE = D.DO_CODE AND M.MH_CODE = @mhCode" & _
+                " LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE" & _
+                " WHERE D.DOC_STATUS = 'Y' AND D.DOC_CONSULTING = 'Y' AND UPPER(D.DOC_NAME) LIKE '%' || UPPER(@word) || '%'"
+            If Not String.IsNullOrEmpty(dpCode) Then sql &= " AND D.DP_CODE = @dpCode"
+            Return DataAccess.GetDataTable(sql & " ORDER BY D.DOC_NAME", "@mhCode", mhCode, "@word", sWord, "@dpCode", dpCode)
         End Function
 
+        ''' <summary>The sessions the doctor consults in the hospital whose name holds the word.</summary>
         Public Function GetDoctorsession(ByVal sWord As String, ByVal mhCode As String, ByVal doCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT S.CSC_DESC, S.CS_CODE FROM CONSULTSESSION S" & _
+                " JOIN DOCTORSESSION DS ON DS.CS_CODE = S.CS_CODE AND DS.DO_CODE = @doCode AND DS.MH_CODE = @mhCode" & _
+                " WHERE UPPER(S.CSC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY S.CSC_DESC", "@doCode", doCode, "@mhCode", mhCode, "@word", sWord)
         End Function
 
+        ''' <summary>The rooms of the hospital's OPD whose name holds the word that the doctor sits in on the date's weekday.</summary>
         Public Function GetDoctorsConsultingRoom(ByVal consultDate As Date, ByVal mhCode As String, ByVal opdcCode As String, ByVal sWord As String, ByVal doCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT R.CRC_DESC, R.CRC_CODE AS crc_code FROM CONSULTROOM R" & _
+                " JOIN OPDMASTER O ON O.OPDC_CODE = R.OPDC_CODE AND O.MH_CODE = @mhCode" & _
+                " WHERE R.OPDC_CODE = @opdcCode AND UPPER(R.CRC_DESC) LIKE '%' || UPPER(@word) || '%'" & _
+                " AND EXISTS (SELECT 1 FROM DOCTORROOM DR WHERE DR.CRC_CODE = R.CRC_CODE AND DR.DO_CODE = @doCode AND DR.DRN_WEEKDAY = @weekday)" & _
+                " ORDER BY R.CRC_DESC", "@mhCode", mhCode, "@opdcCode", opdcCode, "@word", sWord, "@doCode", doCode, "@weekday", CInt(consultDate.DayOfWeek))
         End Function
 
+        ''' <summary>The departments whose name holds the word that have an active doctor in the hospital.</summary>
         Public Function GetDoctorDepartments(ByVal mhCode As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT P.DPC_DESC, P.DP_CODE, P.DPC_PTNOSTARTCHAR FROM DEPARTMENT P" & _
+                " WHERE UPPER(P.DPC_DESC) LIKE '%' || UPPER(@word) || '%'" & _
+                " AND EXISTS (SELECT 1 FROM DOCTOR D JOIN DOCTOR_MULTI M ON M.DO_CODE = D.DO_CODE AND M.MH_CODE = @mhCode" & _
+                " WHERE D.DP_CODE = P.DP_CODE AND D.DOC_STATUS = 'Y') ORDER BY P.DPC_DESC", "@word", sWord, "@mhCode", mhCode)
         End Function
 
+        ''' <summary>The departments whose name holds the word that have an active consulting doctor in the hospital.</summary>
         Public Function GetConsultDepartments(ByVal mhCode As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT P.DPC_DESC, P.DP_CODE, P.DPC_PTNOSTARTCHAR FROM DEPARTMENT P" & _
+                " WHERE UPPER(P.DPC_DESC) LIKE '%' || UPPER(@word) || '%'" & _
+                " AND EXISTS (SELECT 1 FROM DOCTOR D JOIN DOCTOR_MULTI M ON M.DO_CODE = D.DO_CODE AND M.MH_CODE = @mhCode" & _
+                " WHERE D.DP_CODE = P.DP_CODE AND D.DOC_STATUS = 'Y' AND D.DOC_CONSULTING = 'Y') ORDER BY P.DPC_DESC", "@word", sWord, "@mhCode", mhCode)
         End Function
 
+        ''' <summary>The insurers whose name holds the word, served in the hospital when one is given.</summary>
         Public Function GetInsurance(ByVal sWord As String, ByVal mhCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTPAbasedInsurance("", sWord, mhCode)
         End Function
 
+        ''' <summary>The insurers whose name holds the word, of the TPA and served in the hospital when these are given.</summary>
         Public Function GetTPAbasedInsurance(ByVal tpaCode As String, ByVal sWord As String, ByVal mhCode As String) As DataTable
-            Throw New NotImplementedException()
+            Dim sql As String = "SELECT I.IN_CODE AS in_CODE, I.INC_DESC AS inC_DESC, I.INC_ONLVALIDTN AS ONLVALIDTN, I.INC_COPAYDED_SPLIT, I.INC_MEMIDFORMAT, C.CUC_NAME, I.CU_CODE" & _
+                " FROM INSURANCE I LEFT JOIN CUSTOMER C ON C.CU_CODE = I.CU_CODE" & _
+                " WHERE UPPER(I.INC_DESC) LIKE '%' || UPPER(@word) || '%'"
+            If Not String.IsNullOrEmpty(tpaCode) Then sql &= " AND EXISTS (SELECT 1 FROM TPAINSURANCE T WHERE T.IN_CODE = I.IN_CODE AND T.TP_CODE = @tpaCode)"
+            If Not String.IsNullOrEmpty(mhCode) Then sql &= " AND EXISTS (SELECT 1 FROM CUSTOMER_MULTI CM WHERE CM.CU_CODE = I.CU_CODE AND CM.MH_CODE = @mhCode)"
+            Return DataAccess.GetDataTable(sql & " ORDER BY I.INC_DESC", "@word", sWord, "@tpaCode", tpaCode, "@mhCode", mhCode)
         End Function
 
+        ''' <summary>The schemes whose name holds the word, at most maxRows of them (0: all).</summary>
         Public Function GetAllScheme(ByVal sWord As String, ByVal maxRows As Integer) As DataTable
-            Throw New NotImplementedException()
+            Dim sql As String = "SELECT SC_CODE, SCC_DESC FROM SCHEME WHERE UPPER(SCC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY SCC_DESC"
+            If maxRows > 0 Then sql &= " LIMIT @maxRows"
+            Return DataAccess.GetDataTable(sql, "@word", sWord, "@maxRows", maxRows)
         End Function
 
+        ''' <summary>The insured organisations whose name holds the word.</summary>
         Public Function GetInsuranceOrganisation(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT IO_CODE AS ORGANISATIONCODE, IOC_DESC AS ORGANISATION FROM INSORGANISATION" & _
+                " WHERE UPPER(IOC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY IOC_DESC", "@word", sWord)
         End Function
 
+        ''' <summary>The insurer's policies whose name holds the word; with tpaFlag "Y" only those through the TPA.</summary>
         Public Function GetPolicy(ByVal insCode As String, ByVal tpaCode As String, ByVal sWord As String, ByVal poCode As String, ByVal tpaFlag As String) As DataTable
-            Throw New NotImplementedException()
+            Dim sql As String = "SELECT PO_CODE, POC_NAME, PO_COPAYFORALL FROM POLICY WHERE IN_CODE = @insCode AND UPPER(POC_NAME) LIKE '%' || UPPER(@word) || '%'"
+            If tpaFlag = "Y" Then sql &= " AND TP_CODE = @tpaCode"
+            If Not String.IsNullOrEmpty(poCode) Then sql &= " AND PO_CODE = @poCode"
+            Return DataAccess.GetDataTable(sql & " ORDER BY POC_NAME", "@insCode", insCode, "@word", sWord, "@tpaCode", tpaCode, "@poCode", poCode)
         End Function
 
+        ''' <summary>The TPAs whose name holds the word, with their scheme.</summary>
         Public Function GetTPANameOP(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return New SettingsBLL().GetTPA(sWord)
         End Function
 
+        ''' <summary>The referral hospitals whose name holds the word.</summary>
         Public Function Getrefhospital(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT RHC_DESC, RH_CODE FROM REFHOSPITAL WHERE UPPER(RHC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY RHC_DESC", "@word", sWord)
         End Function
 
+        ''' <summary>The referral hospital's referring doctors whose name holds the word.</summary>
         Public Function GetrefDoctor(ByVal rhCode As String, ByVal sWord As String, ByVal defaultDoctor As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT RDC_NAME AS DOC_NAME, RD_CODE AS DO_CODE FROM REFDOCTOR" & _
+                " WHERE RH_CODE = @rhCode AND UPPER(RDC_NAME) LIKE '%' || UPPER(@word) || '%' ORDER BY RDC_NAME", "@rhCode", rhCode, "@word", sWord)
         End Function
 
         Public Function GetTaluk(ByVal sWord As String, ByVal maxRows As Integer) As DataTable

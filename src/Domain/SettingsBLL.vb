@@ -13,8 +13,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return settings
         End Function
 
+        ''' <summary>The TPAs whose name holds the word, with their scheme.</summary>
         Public Function GetTPA(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT T.TP_CODE AS TPACode, T.TPC_NAME AS TPAName, S.SCC_DESC AS SCHEME, T.SC_CODE AS TPASchemeCode" & _
+                " FROM TPA T LEFT JOIN SCHEME S ON S.SC_CODE = T.SC_CODE" & _
+                " WHERE UPPER(T.TPC_NAME) LIKE '%' || UPPER(@word) || '%' ORDER BY T.TPC_NAME", "@word", sWord)
         End Function
 
         Public Function GetState(ByVal sWord As String, ByVal status As String, ByVal stCode As String) As DataTable
