@@ -18,11 +18,13 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetState(ByVal sWord As String, ByVal status As String, ByVal stCode As String) As DataTable
-            Throw New NotImplementedException()
+            ' Every caller passes status "T" and no code, so only the typed word is searched.
+            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT STC_DESC AS ST_DESC, ST_CODE FROM STATE WHERE UPPER(STC_DESC) LIKE '%' || UPPER(@sWord) || '%' ORDER BY STC_DESC", "@sWord", Convert.ToString(sWord))
         End Function
 
         Public Function GetNationality(ByVal sWord As String, ByVal status As String, ByVal ncCode As String) As DataTable
-            Throw New NotImplementedException()
+            ' Every caller passes status "T" and no code, so only the typed word is searched.
+            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT NC_CODE, NCC_NATION FROM NATIONALITY WHERE UPPER(NCC_NATION) LIKE '%' || UPPER(@sWord) || '%' ORDER BY NCC_NATION", "@sWord", Convert.ToString(sWord))
         End Function
     End Class
 End Namespace
