@@ -176,6 +176,18 @@ Partial Public Class PFAjaxRequest
 
                 Case "TV_ConsultDepartment"
                     GetConsultDepartment(Request("mhCode"), Request("searchval"), Request("From"))
+                Case "FB_GetPatientsForFbGeneration"
+                    FB_GetPatientsForFbGeneration(Request("FromDate"), Request("Type"))
+                Case "FB_GetPatientsList"
+                    FB_GetPatientsList(Request("FromDate"), Request("Type"), Request("OPD"), Request("Dept"))
+                Case "FB_GetFeedBacks"
+                    FB_GetFeedBacks(Request("FromDate"), If(IsNothing(Request("ToDate")) = True, "", Request("ToDate")), If(IsNothing(Request("Type")) = True, "I", Request("Type")), If(IsNothing(Request("Status")) = True, "All", Request("Status")), If(IsNothing(Request("chkPending")) = True, "", Request("chkPending")), If(IsNothing(Request("chkCompleted")) = True, "", Request("chkCompleted")))
+                Case "FB_GetPendingFeedBacksForCancel"
+                    FB_GetPendingFeedBacksForCancel(Request("FromDate"), If(IsNothing(Request("ToDate")) = True, "", Request("ToDate")), If(IsNothing(Request("Type")) = True, "I", Request("Type")), If(IsNothing(Request("PatientId")) = True, "", Request("PatientId")), If(IsNothing(Request("Flag")) = True, "", Request("Flag")), If(IsNothing(Request("Mode")) = True, "", Request("Mode")))
+                Case "FB_GetActionPendingList"
+                    FB_GetActionPendingList(Request("FromDate"), If(IsNothing(Request("ToDate")) = True, "", Request("ToDate")), If(IsNothing(Request("Type")) = True, "I", Request("Type")), If(IsNothing(Request("Group")) = True, "", Request("Group")), If(IsNothing(Request("chkActionPending")) = True, "", Request("chkActionPending")))
+                Case "FB_GetOptionList"
+                    FB_GetOptionList(Request("sWord"))
 
             End Select
 
