@@ -149,6 +149,12 @@ Partial Public Class PFAjaxRequest
                     GetPatientAppointNotes(Request("PtNo"))
                 Case "OP_GetUser"
                     OP_GetUser(Request("sWord"), Request("MhCode"))
+                Case "EMR_LoadPatientInfo"
+                    EMR_LoadPatientInfo(Request("sPatientNo"))
+                Case "EMR_GetDateTime"
+                    EMR_GetDateTime()
+                Case "EMR_EmployeeList"
+                    EMR_EmployeeList(Request("sWord"))
                 Case "GetMlctype"
                     GetMlctype(Request("sWord"))
                 Case "GetRelations"

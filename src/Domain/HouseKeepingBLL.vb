@@ -1,7 +1,10 @@
 Namespace Cylaza.Mediware.CAS.Domain
     Public Class HouseKeepingBLL
+        ''' <summary>The employees as EMPCODE and EMPNAME, in name order; the condition is appended as given (it starts with AND).</summary>
         Public Function GetEmployee(ByVal moduleCode As String, ByVal empCode As String, ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Dim sql As String = "SELECT EMPMASTER.EM_CODE AS EMPCODE, EMPMASTER.EMC_NAME AS EMPNAME FROM EMPMASTER WHERE 1 = 1"
+            If empCode <> "" Then sql &= " AND EMPMASTER.EM_CODE = @empCode"
+            Return DataAccess.GetDataTable(sql & condition & " ORDER BY EMPMASTER.EMC_NAME", "@empCode", empCode)
         End Function
     End Class
 End Namespace
