@@ -274,6 +274,7 @@ CREATE TABLE EMPLOYMAST (
   DS_CODE    VARCHAR2(10),
   DP_CODE    VARCHAR2(10),
   CO_CODE    VARCHAR2(10)
+);
 
 -- Issue 6: RegistrationLookups
 -- Consulting sessions, and the sessions a doctor consults in a hospital.
@@ -357,6 +358,7 @@ CREATE TABLE REFDOCTOR (
   RD_CODE  VARCHAR2(10) PRIMARY KEY,
   RDC_NAME VARCHAR2(100) NOT NULL,
   RH_CODE  VARCHAR2(10) NOT NULL
+);
 
 -- Issue 7: RegionLookups
 -- The address masters, each below the next: nation (NATIONALITY), state, district, taluk, region (city or place, with its pin code).
@@ -412,6 +414,7 @@ CREATE TABLE BLOODGROUP (
 CREATE TABLE AGENT (
   AG_CODE  VARCHAR2(10) PRIMARY KEY,
   AGC_NAME VARCHAR2(100) NOT NULL
+);
 
 -- Issue 8: Feedback
 -- In-patient admissions (IPD_DISC is the discharge date), their beds and their discharge requests.
