@@ -57,19 +57,41 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetAppointmentDetails(ByVal hoCode As String, ByVal doCode As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal ptNo As String, ByVal ptName As String) As DataTable
-            Throw New NotImplementedException()
+            ' The bookings of the hospital from fromDate to the end of toDate; doctor code empty or "0" means every doctor.
+            Return DataAccess.GetDataTable("SELECT A.APBK_SLNO, A.APBK_APPHOSPITALCODE, A.APBK_DOCTORCODE, A.APBK_APPDATE, A.APBK_APPFROM, A.APBK_APPTOKEN, A.APBK_PTNO, A.APBK_PTNAME, A.APBK_PTMOBILE," &
+                " A.APBK_APPCONFIRM, A.APBK_APPARRIVALMARK, A.APBK_APPCANCEL, A.APBK_APPSTANDBY, A.APBK_APPREMARKS, NVL(P.PTN_YEARAGE, A.APBK_YEARAGE) AS YEARAGE, P.PTN_MONTHAGE AS MONTHAGE," &
+                " P.PTN_DAYAGE AS DAYAGE, NVL(P.PTC_SEX, A.APBK_SEX) AS SEX, N.NCC_NATION AS Nationality, D.DOC_NAME, P.PTC_PATIENTIMAGENAME AS PATIENTPHOTO, P.PTC_LOPHONE" &
+                " FROM APPBOOKING A LEFT JOIN PATIENT P ON P.PT_NO = A.APBK_PTNO LEFT JOIN NATIONALITY N ON N.NC_CODE = P.NC_CODE LEFT JOIN DOCTOR D ON D.DO_CODE = A.APBK_DOCTORCODE" &
+                " WHERE A.APBK_APPHOSPITALCODE = @hoCode AND A.APBK_APPDATE >= @fromDate AND A.APBK_APPDATE < @toDate" &
+                " AND (@doCode IS NULL OR @doCode = '' OR @doCode = '0' OR A.APBK_DOCTORCODE = @doCode)" &
+                " AND (@ptNo IS NULL OR @ptNo = '' OR A.APBK_PTNO = @ptNo)" &
+                " AND (@ptName IS NULL OR @ptName = '' OR UPPER(A.APBK_PTNAME) LIKE '%' || UPPER(@ptName) || '%')",
+                "@hoCode", hoCode, "@fromDate", fromDate.Date, "@toDate", toDate.Date.AddDays(1), "@doCode", doCode, "@ptNo", ptNo, "@ptName", ptName)
         End Function
 
         Public Function GetOutPatientList(ByVal doCode As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal status As String) As DataTable
-            Throw New NotImplementedException()
+            ' The visits from fromDate to the end of toDate; doctor code empty or "0" means every doctor, an empty status every status.
+            Return DataAccess.GetDataTable("SELECT V.VSC_SLNO, V.VSC_SLNO AS VSC_SLNOUNIQ, V.PT_NO, V.DO_CODE, V.VSC_STATUS, V.VSC_REOPENSTATUS, V.VSC_FIRST, V.VSC_ENT, V.VSN_TOKEN, V.VSN_SERIALNO," &
+                " V.VSD_DATE, V.VSD_APPDATETIME, V.VSD_CONSULTSTART AS ConsultStartTime, V.VSC_INSSLNO AS INS_SLNO, V.SC_CODE AS SchemeCode, V.VSC_EMERGENCY AS EMERGENCY," &
+                " V.VSC_EMERGENCYVISIT AS EMERGENCY_VISIT, V.APBK_SLNO AS Bk_Slno, V.VSC_FOLLOWUP AS Vsc_Followup, P.PT_CODE AS pttype, P.PTC_INFECTSTATUS AS InfectStatus," &
+                " P.PTC_MOBILE, P.PTN_YEARAGE, P.PTN_MONTHAGE AS MONTHAGE, P.PTN_DAYAGE AS DAYAGE, P.PTC_SEX, P.PTC_PTNAME AS PATIENTNAME, P.PTC_PATIENTIMAGENAME AS PATIENTPHOTO," &
+                " S.SAC_ALIAS, N.NCC_NATION AS Nationality, D.DOC_NAME" &
+                " FROM VISITDETL V JOIN PATIENT P ON P.PT_NO = V.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE LEFT JOIN NATIONALITY N ON N.NC_CODE = P.NC_CODE" &
+                " LEFT JOIN DOCTOR D ON D.DO_CODE = V.DO_CODE" &
+                " WHERE V.VSD_DATE >= @fromDate AND V.VSD_DATE < @toDate" &
+                " AND (@doCode IS NULL OR @doCode = '' OR @doCode = '0' OR V.DO_CODE = @doCode)" &
+                " AND (@status IS NULL OR @status = '' OR V.VSC_STATUS = @status)",
+                "@fromDate", fromDate.Date, "@toDate", toDate.Date.AddDays(1), "@doCode", doCode, "@status", status)
         End Function
 
         Public Function GetClinicWiseNewOld(ByVal hoCode As String) As String
-            Throw New NotImplementedException()
+            Dim dt As DataTable = DataAccess.GetDataTable("SELECT MHC_CLINICWISENEWOLD FROM HOSPITAL WHERE MH_CODE = @hoCode", "@hoCode", hoCode)
+            If dt.Rows.Count = 0 Then Return ""
+            Return Convert.ToString(dt.Rows(0)("MHC_CLINICWISENEWOLD"))
         End Function
 
         Public Function GetPatientAppointmentNotes(ByVal bookingSlno As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT APBK_PTNO AS PT_NO, APBK_APPREMARKS AS PTC_REMARKS FROM APPBOOKING WHERE APBK_SLNO = @bookingSlno", "@bookingSlno", bookingSlno)
         End Function
     End Class
 End Namespace
