@@ -114,3 +114,26 @@ Public Class FrontDeskTests
         Assert.Contains(notes, body)
     End Sub
 End Class
+
+' Changes the one settings row, so it runs alone, after the tests that read it.
+<CollectionDefinition("HospitalSettings", DisableParallelization:=True)>
+Public Class HospitalSettingsCollection
+End Class
+
+<Collection("HospitalSettings")>
+Public Class AppointmentModeTests
+    <Fact>
+    Public Sub TimeSlotModeShowsAppointmentTimeInPlaceOfToken()
+        Site.Sql("UPDATE HOSPITALSETTINGS SET HSC_APPOINTMENTMODE = 'S'")
+        Try
+            Dim s As Site = Site.SignedIn()
+            s.Page("OP_SetMHCode", "MH_Code", "H3", "CounterCode", "I3C1", "countername", "Zephyr Counter One")
+            Dim body As String = s.Page("GetOPList", "docode", "I3D1", "Screen", "Op")
+            Assert.Contains("<th>Appointment Time</th>", body)
+            Assert.DoesNotContain("<th style='text-align:center;'>Token</th>", body)
+            Assert.Contains("Zephyr Alpha", body)
+        Finally
+            Site.Sql("UPDATE HOSPITALSETTINGS SET HSC_APPOINTMENTMODE = 'T'")
+        End Try
+    End Sub
+End Class

@@ -22,6 +22,15 @@ Public Class Site
         Return Fetch("/OP/OPAjaxRequest.aspx" & query)
     End Function
 
+    ''' <summary>Runs one SQL statement on the test database, whose port the test command exports as DB_PORT.</summary>
+    Public Shared Sub Sql(ByVal statement As String)
+        Dim info As New System.Diagnostics.ProcessStartInfo("mariadb", "--protocol=tcp -h 127.0.0.1 -u root cas -P " & Environment.GetEnvironmentVariable("DB_PORT") & " -e """ & statement & """") With {.UseShellExecute = False}
+        Using p As System.Diagnostics.Process = System.Diagnostics.Process.Start(info)
+            p.WaitForExit()
+            Assert.Equal(0, p.ExitCode)
+        End Using
+    End Sub
+
     Public Function Fetch(ByVal path As String) As String
         Return client.GetStringAsync(BaseUrl & path).Result
     End Function

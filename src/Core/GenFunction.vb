@@ -34,10 +34,10 @@ Namespace Cylaza.Mediware.Core
             Return Convert.ToDateTime(value).ToString(format, System.Globalization.CultureInfo.InvariantCulture)
         End Function
 
-        ''' <summary>Formats the time of a date value, as the server's local time.</summary>
+        ''' <summary>Formats the time of a date value.</summary>
         Public Function GetLocalTime(ByVal value As Object, ByVal format As String) As String
             If value Is Nothing OrElse IsDBNull(value) OrElse Convert.ToString(value) = "" Then Return ""
-            Return Convert.ToDateTime(value).ToLocalTime().ToString(format, System.Globalization.CultureInfo.InvariantCulture)
+            Return Convert.ToDateTime(value).ToString(format, System.Globalization.CultureInfo.InvariantCulture)
         End Function
     End Class
 End Namespace
