@@ -103,7 +103,35 @@ Partial Class PFAjaxRequest
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The hospital's procedures, of the outlet when one is given, each with its code and the rate of the
+    ''' bill's insurance (insslno) or scheme (sccode), else the general rate. As in OP_RPDoctor, the mode
+    ''' "repeater" picks InsertProcedure and any other InsertTextProcedure, and From=OPB leaves out the
+    ''' procedures blocked for billing in the hospital.
+    ''' </summary>
     Public Sub OP_RPProcedure(ByVal insslno As String, ByVal sccode As String, ByVal mhcode As String, ByVal oucode As String, ByVal seachval As String, ByVal billmode As String, ByVal from As String)
-        Throw New NotImplementedException()
+        Dim obj As New OPBillBLL()
+        Dim dt As New DataTable()
+        Dim sb As New StringBuilder()
+        Try
+            Dim insertFunction As String = "InsertTextProcedure"
+            If billmode = "repeater" Then
+                insertFunction = "InsertProcedure"
+            End If
+            dt = obj.GetRPProcedure(mhcode, oucode, seachval.ToUpper(), sccode, insslno, Not IsNothing(from) AndAlso from = "OPB")
+            If dt.Rows.Count > 0 Then
+                sb.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In dt.Rows
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:" + insertFunction + "('" + JsArg(dr("PCC_DESC")) + "','" & JsArg(dr("PC_CODE")) & "','" & JsArg(dr("PCN_RATE")) & "');"">" & HighlightMatch(dr("PCC_DESC").ToString(), seachval) & "</a></li>")
+            Next
+            If dt.Rows.Count > 0 Then
+                sb.AppendLine("</Ul>")
+            End If
+            Response.Write(sb.ToString)
+        Catch ex As Exception
+            Dim objgen As New GenFunction()
+            objgen.AddToLogFile("Method : " + MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + Current.Request.RawUrl, ex, "", "")
+        End Try
     End Sub
 End Class

@@ -10,8 +10,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return hospitals
         End Function
 
+        ''' <summary>The taxes whose name holds the word, by name.</summary>
         Public Function GetTaxes(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT TX_CODE AS Tx_Code, TXC_DESC AS Txc_Desc, TXN_SALPER AS Txn_Salper FROM TAXMASTER" & _
+                " WHERE UPPER(TXC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY TXC_DESC", "@word", sWord)
         End Function
     End Class
 End Namespace

@@ -1,35 +1,47 @@
 Namespace Cylaza.Mediware.CAS.Domain
     Public Class OPBillBLL
+        ''' <summary>The active doctors meeting the page's condition (it begins with "and"), by name.</summary>
         Public Function GetDoctor(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT DOCTOR.DOC_NAME, DOCTOR.DO_CODE FROM DOCTOR WHERE DOCTOR.DOC_STATUS = 'Y' " & condition & " ORDER BY DOCTOR.DOC_NAME")
         End Function
 
+        ''' <summary>The customers meeting the page's condition (it begins with "and"), by name.</summary>
         Public Function GetCustomer(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT CUSTOMER.CUC_NAME, CUSTOMER.CU_CODE, CUSTOMER.CUC_BLACKLISTED FROM CUSTOMER WHERE 1 = 1 " & condition & " ORDER BY CUSTOMER.CUC_NAME")
         End Function
 
+        ''' <summary>The active doctors, one row a hospital they work in (DOCTOR_MULTI), meeting the page's condition (it begins with "and"), with their tax.</summary>
         Public Function GetRPDoctor(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT DOCTOR.DOC_NAME, DOCTOR.DO_CODE, DOCTOR.DOC_TAXCODE, TAXMASTER.TXC_DESC, TAXMASTER.TXN_SALPER, DOCTOR.DON_TAXSPLITPER" & _
+                " FROM DOCTOR JOIN DOCTOR_MULTI ON DOCTOR_MULTI.DO_CODE = DOCTOR.DO_CODE" & _
+                " LEFT JOIN TAXMASTER ON TAXMASTER.TX_CODE = DOCTOR.DOC_TAXCODE" & _
+                " WHERE DOCTOR.DOC_STATUS = 'Y' " & condition & " ORDER BY DOCTOR.DOC_NAME")
         End Function
 
+        ''' <summary>The customers, one row a hospital they are served in (CUSTOMER_MULTI), meeting the page's condition (it begins with "and").</summary>
         Public Function GetRPCustomer(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT CUSTOMER.CUC_NAME, CUSTOMER.CU_CODE, CUSTOMER.CUC_BLACKLISTED FROM CUSTOMER" & _
+                " JOIN CUSTOMER_MULTI ON CUSTOMER_MULTI.CU_CODE = CUSTOMER.CU_CODE WHERE 1 = 1 " & condition & " ORDER BY CUSTOMER.CUC_NAME")
         End Function
 
+        ''' <summary>The salutations meeting the page's condition (it begins with "and"), in the given order, else by alias.</summary>
         Public Function GetRPSalutation(ByVal condition As String, ByVal orderBy As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT SALUTATION.SAC_ALIAS, SALUTATION.SA_CODE FROM SALUTATION WHERE 1 = 1 " & condition & " ORDER BY " & If(String.IsNullOrEmpty(orderBy), "SALUTATION.SAC_ALIAS", orderBy))
         End Function
 
+        ''' <summary>The patient types meeting the page's condition (it begins with "and"), by name.</summary>
         Public Function GetRPPattype(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT PATTYPE.PTC_DESC, PATTYPE.PT_CODE FROM PATTYPE WHERE 1 = 1 " & condition & " ORDER BY PATTYPE.PTC_DESC")
         End Function
 
+        ''' <summary>The discount authorities meeting the page's condition (it begins with "and"), by name.</summary>
         Public Function GetRPDiscountAuthority(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT DISCOUNTAUTHORITY.DAC_DESC, DISCOUNTAUTHORITY.DA_CODE FROM DISCOUNTAUTHORITY WHERE 1 = 1 " & condition & " ORDER BY DISCOUNTAUTHORITY.DAC_DESC")
         End Function
 
+        ''' <summary>The discount categories meeting the page's condition (it begins with "and"), by name.</summary>
         Public Function GetRPDiscountCategory(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT DISCOUNTCATEGORY.DCC_DESC, DISCOUNTCATEGORY.DC_CODE FROM DISCOUNTCATEGORY WHERE 1 = 1 " & condition & " ORDER BY DISCOUNTCATEGORY.DCC_DESC")
         End Function
 
         ''' <summary>A bill's lines: procedure, gross (rate times quantity), discount, refund and net.</summary>
@@ -99,6 +111,22 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         Public Function GetPatientAppointmentNotes(ByVal bookingSlno As String) As DataTable
             Throw New NotImplementedException()
+        End Function
+
+        ''' <summary>
+        ''' The hospital's procedures whose name holds the word, of the outlet when one is given, leaving out those
+        ''' blocked for billing in the hospital when billableOnly; each at the insurer's rate for it, else the
+        ''' scheme's, else the general rate (PCN_RATE).
+        ''' </summary>
+        Public Function GetRPProcedure(ByVal mhCode As String, ByVal ouCode As String, ByVal sWord As String, ByVal scCode As String, ByVal inCode As String, ByVal billableOnly As Boolean) As DataTable
+            Dim sql As String = "SELECT P.PCC_DESC, P.PC_CODE, COALESCE(I.IRN_RATE, S.SRN_RATE, P.PCN_RATE) AS PCN_RATE FROM PROCEDUREMAST P" & _
+                " JOIN PROCEDURE_MULTI M ON M.PC_CODE = P.PC_CODE AND M.MH_CODE = @mhCode" & _
+                " LEFT JOIN SCHEMERATE S ON S.PC_CODE = P.PC_CODE AND S.SC_CODE = @scCode" & _
+                " LEFT JOIN INSURANCERATE I ON I.PC_CODE = P.PC_CODE AND I.IN_CODE = @inCode" & _
+                " WHERE UPPER(P.PCC_DESC) LIKE '%' || UPPER(@word) || '%'"
+            If Not String.IsNullOrEmpty(ouCode) Then sql &= " AND EXISTS (SELECT 1 FROM PROCEDURE_OUTLET O WHERE O.PC_CODE = P.PC_CODE AND O.OU_CODE = @ouCode)"
+            If billableOnly Then sql &= " AND M.PMC_BLOCKBILL = 'N'"
+            Return DataAccess.GetDataTable(sql & " ORDER BY P.PCC_DESC", "@mhCode", mhCode, "@scCode", scCode, "@inCode", inCode, "@word", sWord, "@ouCode", ouCode)
         End Function
     End Class
 End Namespace

@@ -149,8 +149,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT AGC_NAME AS Agc_Name, AG_CODE AS Ag_Code FROM AGENT WHERE UPPER(AGC_NAME) LIKE '%' || UPPER(@sWord) || '%' ORDER BY AGC_NAME", "@sWord", Convert.ToString(sWord))
         End Function
 
+        ''' <summary>The complimentary types the user may give whose name holds the word.</summary>
         Public Function GetComplementType(ByVal usCode As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT T.CMT_DESC, T.CMT_CODE FROM COMPLEMENTTYPE T" & _
+                " JOIN COMPLEMENTTYPE_USER U ON U.CMT_CODE = T.CMT_CODE AND U.US_CODE = @usCode" & _
+                " WHERE UPPER(T.CMT_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY T.CMT_DESC", "@usCode", usCode, "@word", sWord)
         End Function
     End Class
 End Namespace
