@@ -118,7 +118,7 @@ Partial Class PFAjaxRequest
             If billmode = "repeater" Then
                 insertFunction = "InsertProcedure"
             End If
-            dt = obj.GetRPProcedure(mhcode, oucode, seachval.ToUpper(), sccode, insslno, Not IsNothing(from) AndAlso from = "OPB")
+            dt = obj.GetRPProcedure(mhcode, oucode, seachval.ToUpper(), sccode, insslno, from = "OPB")
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")
             End If

@@ -24,9 +24,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " JOIN CUSTOMER_MULTI ON CUSTOMER_MULTI.CU_CODE = CUSTOMER.CU_CODE WHERE 1 = 1 " & condition & " ORDER BY CUSTOMER.CUC_NAME")
         End Function
 
-        ''' <summary>The salutations meeting the page's condition (it begins with "and"), in the given order, else by alias.</summary>
+        ''' <summary>The salutations meeting the page's condition (it begins with "and"), by alias.</summary>
         Public Function GetRPSalutation(ByVal condition As String, ByVal orderBy As String) As DataTable
-            Return DataAccess.GetDataTable("SELECT SALUTATION.SAC_ALIAS, SALUTATION.SA_CODE FROM SALUTATION WHERE 1 = 1 " & condition & " ORDER BY " & If(String.IsNullOrEmpty(orderBy), "SALUTATION.SAC_ALIAS", orderBy))
+            Return DataAccess.GetDataTable("SELECT SALUTATION.SAC_ALIAS, SALUTATION.SA_CODE FROM SALUTATION WHERE 1 = 1 " & condition & " ORDER BY SALUTATION.SAC_ALIAS")
         End Function
 
         ''' <summary>The patient types meeting the page's condition (it begins with "and"), by name.</summary>
@@ -111,7 +111,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetOutPatientList(ByVal doCode As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal status As String) As DataTable
-            ' The visits from fromDate to the end of toDate; doctor code empty or "0" means every doctor, an empty status every status.
+            ' The visits from fromDate to the end of toDate; doctor code empty or "0" means every doctor.
             Return DataAccess.GetDataTable("SELECT V.VSC_SLNO, V.VSC_SLNO AS VSC_SLNOUNIQ, V.PT_NO, V.DO_CODE, V.VSC_STATUS, V.VSC_REOPENSTATUS, V.VSC_FIRST, V.VSC_ENT, V.VSN_TOKEN, V.VSN_SERIALNO," &
                 " V.VSD_DATE, V.VSD_APPDATETIME, V.VSD_CONSULTSTART AS ConsultStartTime, V.VSC_INSSLNO AS INS_SLNO, V.SC_CODE AS SchemeCode, V.VSC_EMERGENCY AS EMERGENCY," &
                 " V.VSC_EMERGENCYVISIT AS EMERGENCY_VISIT, V.APBK_SLNO AS Bk_Slno, V.VSC_FOLLOWUP AS Vsc_Followup, P.PT_CODE AS pttype, P.PTC_INFECTSTATUS AS InfectStatus," &
@@ -120,9 +120,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " FROM VISITDETL V JOIN PATIENT P ON P.PT_NO = V.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE LEFT JOIN NATIONALITY N ON N.NC_CODE = P.NC_CODE" &
                 " LEFT JOIN DOCTOR D ON D.DO_CODE = V.DO_CODE" &
                 " WHERE V.VSD_DATE >= @fromDate AND V.VSD_DATE < @toDate" &
-                " AND (@doCode IS NULL OR @doCode = '' OR @doCode = '0' OR V.DO_CODE = @doCode)" &
-                " AND (@status IS NULL OR @status = '' OR V.VSC_STATUS = @status)",
-                "@fromDate", fromDate.Date, "@toDate", toDate.Date.AddDays(1), "@doCode", doCode, "@status", status)
+                " AND (@doCode IS NULL OR @doCode = '' OR @doCode = '0' OR V.DO_CODE = @doCode)",
+                "@fromDate", fromDate.Date, "@toDate", toDate.Date.AddDays(1), "@doCode", doCode)
         End Function
 
         Public Function GetClinicWiseNewOld(ByVal hoCode As String) As String

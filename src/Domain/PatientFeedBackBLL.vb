@@ -52,7 +52,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>
         ''' The visits the condition (starting with AND, naming PATIENT, DOCTOR and visitdetl) selects;
         ''' VSD_DATE comes back as dd-MM-yyyy text, VISIT as the arrival time, count as the visit's
-        ''' feedbacks. An empty orderBy orders by visit date.
+        ''' feedbacks, by visit date.
         ''' </summary>
         Public Function GetOutPatientList(ByVal condition As String, ByVal orderBy As String) As DataTable
             Dim sql As String = "SELECT VISITDETL.PT_NO, PATIENT.PTC_PATIENTIMAGENAME PATIENTPHOTO, SALUTATION.SAC_ALIAS sac_alias, PATIENT.PTC_PTNAME PATIENTNAME," &
@@ -68,7 +68,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " LEFT JOIN SPECIALITY ON SPECIALITY.SP_CODE = DOCTOR.SP_CODE" &
                 " LEFT JOIN DEPARTMENT ON DEPARTMENT.DP_CODE = SPECIALITY.DP_CODE" &
                 " WHERE 1 = 1 " & condition &
-                " ORDER BY " & If(orderBy = "", "VISITDETL.VSD_DATE, VISITDETL.VSC_SLNO", orderBy)
+                " ORDER BY VISITDETL.VSD_DATE, VISITDETL.VSC_SLNO"
             Return DataAccess.GetDataTable(sql)
         End Function
 

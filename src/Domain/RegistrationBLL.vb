@@ -74,8 +74,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetPolicy(ByVal insCode As String, ByVal tpaCode As String, ByVal sWord As String, ByVal poCode As String, ByVal tpaFlag As String) As DataTable
             Dim sql As String = "SELECT PO_CODE, POC_NAME, PO_COPAYFORALL FROM POLICY WHERE IN_CODE = @insCode AND UPPER(POC_NAME) LIKE '%' || UPPER(@word) || '%'"
             If tpaFlag = "Y" Then sql &= " AND TP_CODE = @tpaCode"
-            If Not String.IsNullOrEmpty(poCode) Then sql &= " AND PO_CODE = @poCode"
-            Return DataAccess.GetDataTable(sql & " ORDER BY POC_NAME", "@insCode", insCode, "@word", sWord, "@tpaCode", tpaCode, "@poCode", poCode)
+            Return DataAccess.GetDataTable(sql & " ORDER BY POC_NAME", "@insCode", insCode, "@word", sWord, "@tpaCode", tpaCode)
         End Function
 
         ''' <summary>The TPAs whose name holds the word, with their scheme.</summary>
