@@ -1,22 +1,4 @@
 Public Class BillingLookupsTests
-    ''' <summary>The visible text of each list item, in order, the highlighted typed word shown as *.</summary>
-    Private Shared Function Items(ByVal body As String) As String
-        Dim found As New List(Of String)
-        For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(body, "<li><a href=[^>]*>(.*?)</a></li>")
-            found.Add(m.Groups(1).Value.Replace("<span style='color:red'>numbat</span>", "*"))
-        Next
-        Return String.Join("|", found)
-    End Function
-
-    ''' <summary>Calls a ReqType with the query's name=value pairs, the search word in place of {0}.</summary>
-    Private Shared Function Call5(ByVal site As Site, ByVal reqType As String, ByVal query As String, ByVal word As String) As String
-        Dim pairs As New List(Of String)
-        For Each pair As String In String.Format(query, word).Split("&"c)
-            pairs.AddRange(pair.Split(New Char() {"="c}, 2))
-        Next
-        Return site.Page(reqType, pairs.ToArray())
-    End Function
-
     <Theory>
     <InlineData("OP_Doctor", "searchval={0}&type=", "DR * ALPHA|DR * BRAVO|DR * CHARLIE", "")>
     <InlineData("OP_DirectDoctor", "searchval={0}&type=", "DR * ALPHA|DR * BRAVO|DR * CHARLIE", "")>
@@ -37,8 +19,8 @@ Public Class BillingLookupsTests
     <InlineData("OP_RPProcedure", "insslno=&sccode=&MhCode=H5&ouCode=&searchval={0}&BillMode=&From=", "* DRESSING|* SCAN|* XRAY", "")>
     Public Sub ListsTheMatchesHighlightedAndItsEmptyForm(ByVal reqType As String, ByVal query As String, ByVal expected As String, ByVal empty As String)
         Dim site As Site = Site.SignedIn()
-        Assert.Equal(expected, Items(Call5(site, reqType, query, "numbat")))
-        Dim none As String = Call5(site, reqType, query, "zzqq")
+        Assert.Equal(expected, Site.Items(site.Lookup(reqType, query, "numbat"), "numbat"))
+        Dim none As String = site.Lookup(reqType, query, "zzqq")
         If empty = "NoData" Then
             Assert.Matches("^<Ul>\s*<li><a><span +id='spnError' style='color:red'>No Data Found </span></a></li>\s*</Ul>\s*$", none)
         Else
@@ -49,21 +31,21 @@ Public Class BillingLookupsTests
     <Fact>
     Public Sub ComplementTypesAreTheUsersOwnElseNoDataFound()
         Dim site As Site = Site.SignedIn()
-        Assert.Equal("NUMBAT STAFF FREE|NUMBAT VIP FREE", Items(site.Page("RG-GetComplementType", "usCode", "I5US1")))
+        Assert.Equal("NUMBAT STAFF FREE|NUMBAT VIP FREE", Site.Items(site.Page("RG-GetComplementType", "usCode", "I5US1"), "numbat"))
         Assert.Contains(">No Data Found</span>", site.Page("RG-GetComplementType", "usCode", "I5US2"))
     End Sub
 
     <Fact>
     Public Sub CallfromLeavesOutDoctorsBlockedForBillingAndTypeDoctorAddsAll()
         Dim site As Site = Site.SignedIn()
-        Assert.Equal("All|DR * ALPHA|DR * CHARLIE", Items(site.Page("OP_Doctor", "searchval", "numbat", "type", "doctor", "Callfrom", "OPC")))
+        Assert.Equal("All|DR * ALPHA|DR * CHARLIE", Site.Items(site.Page("OP_Doctor", "searchval", "numbat", "type", "doctor", "Callfrom", "OPC"), "numbat"))
         Assert.Contains("InsertDoctor('All','0');", site.Page("OP_Doctor", "searchval", "numbat", "type", "doctor"))
-        Assert.Equal("All|DR * ALPHA|DR * CHARLIE", Items(site.Page("OP_DirectDoctor", "searchval", "numbat", "type", "doctor", "Callfrom", "OPC")))
-        Assert.Equal("DR * ALPHA|DR * CHARLIE", Items(site.Page("OP_crDoctor", "searchval", "numbat", "Callfrom", "OPC")))
+        Assert.Equal("All|DR * ALPHA|DR * CHARLIE", Site.Items(site.Page("OP_DirectDoctor", "searchval", "numbat", "type", "doctor", "Callfrom", "OPC"), "numbat"))
+        Assert.Equal("DR * ALPHA|DR * CHARLIE", Site.Items(site.Page("OP_crDoctor", "searchval", "numbat", "Callfrom", "OPC"), "numbat"))
         ' OP_RPDoctor filters for OPB, not OPC; type=repeater picks InsertDoctor, with the doctor's tax.
-        Assert.Equal("DR * ALPHA|DR * BRAVO", Items(site.Page("OP_RPDoctor", "type", "repeater", "MhCode", "H5", "searchval", "numbat", "Callfrom", "OPC")))
+        Assert.Equal("DR * ALPHA|DR * BRAVO", Site.Items(site.Page("OP_RPDoctor", "type", "repeater", "MhCode", "H5", "searchval", "numbat", "Callfrom", "OPC"), "numbat"))
         Dim opb As String = site.Page("OP_RPDoctor", "type", "repeater", "MhCode", "H5", "searchval", "numbat", "Callfrom", "OPB")
-        Assert.Equal("DR * ALPHA", Items(opb))
+        Assert.Equal("DR * ALPHA", Site.Items(opb, "numbat"))
         Assert.Contains("InsertDoctor('DR NUMBAT ALPHA','I5DO1','I5TX1','NUMBAT GST','18.00','10.00');", opb)
         Assert.Contains("InsertTextDoctor('DR NUMBAT ALPHA','I5DO1','I5TX1','NUMBAT GST','18.00','10.00');", site.Page("OP_RPDoctor", "type", "", "MhCode", "H5", "searchval", "numbat"))
     End Sub
@@ -71,8 +53,8 @@ Public Class BillingLookupsTests
     <Fact>
     Public Sub DirectDoctorListsAtMostFifty()
         Dim site As Site = Site.SignedIn()
-        Assert.Equal(50, Items(site.Page("OP_DirectDoctor", "searchval", "i5cap", "type", "")).Split("|"c).Length)
-        Assert.Equal(55, Items(site.Page("OP_Doctor", "searchval", "i5cap", "type", "")).Split("|"c).Length)
+        Assert.Equal(50, Site.Items(site.Page("OP_DirectDoctor", "searchval", "i5cap", "type", ""), "numbat").Split("|"c).Length)
+        Assert.Equal(55, Site.Items(site.Page("OP_Doctor", "searchval", "i5cap", "type", ""), "numbat").Split("|"c).Length)
     End Sub
 
     <Fact>
@@ -94,9 +76,9 @@ Public Class BillingLookupsTests
     Public Sub ProcedureHonoursOutletFromAndBillMode()
         Dim site As Site = Site.SignedIn()
         Dim lab As String = site.Page("OP_RPProcedure", "insslno", "", "sccode", "", "MhCode", "H5", "ouCode", "I5OU2", "searchval", "numbat", "BillMode", "repeater", "From", "")
-        Assert.Equal("* SCAN|* XRAY", Items(lab))
+        Assert.Equal("* SCAN|* XRAY", Site.Items(lab, "numbat"))
         Assert.Contains("InsertProcedure('NUMBAT SCAN','I5PC2','1200.00');", lab)
-        Assert.Equal("* SCAN|* XRAY", Items(site.Page("OP_RPProcedure", "insslno", "", "sccode", "", "MhCode", "H5", "ouCode", "", "searchval", "numbat", "BillMode", "", "From", "OPB")))
-        Assert.Equal("* ECHO", Items(site.Page("OP_RPProcedure", "insslno", "", "sccode", "", "MhCode", "01", "ouCode", "", "searchval", "numbat", "BillMode", "", "From", "")))
+        Assert.Equal("* SCAN|* XRAY", Site.Items(site.Page("OP_RPProcedure", "insslno", "", "sccode", "", "MhCode", "H5", "ouCode", "", "searchval", "numbat", "BillMode", "", "From", "OPB"), "numbat"))
+        Assert.Equal("* ECHO", Site.Items(site.Page("OP_RPProcedure", "insslno", "", "sccode", "", "MhCode", "01", "ouCode", "", "searchval", "numbat", "BillMode", "", "From", ""), "numbat"))
     End Sub
 End Class

@@ -1,22 +1,4 @@
 Public Class RegistrationLookupsTests
-    ''' <summary>The visible text of each list item, in order.</summary>
-    Private Shared Function Items(ByVal body As String) As String
-        Dim found As New List(Of String)
-        For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(body, "<li><a href=[^>]*>(.*?)</a></li>")
-            found.Add(m.Groups(1).Value.Replace("<span style='color:red'>quoll</span>", "*"))
-        Next
-        Return String.Join("|", found)
-    End Function
-
-    ''' <summary>Calls a ReqType with the query's name=value pairs, the search word in place of {0}.</summary>
-    Private Shared Function Call6(ByVal reqType As String, ByVal query As String, ByVal word As String) As String
-        Dim pairs As New List(Of String)
-        For Each pair As String In String.Format(query, word).Split("&"c)
-            pairs.AddRange(pair.Split(New Char() {"="c}, 2))
-        Next
-        Return Site.SignedIn().Page(reqType, pairs.ToArray())
-    End Function
-
     <Theory>
     <InlineData("RG-GetDoctor", "mhCode=H6&searchval={0}&dpcode=&From=", "DR * ADAMS|DR * BAKER", "")>
     <InlineData("DL-GetSession", "searchval={0}&mhCode=H6&docode=I6DO1", "* EVENING|* MORNING", "NoData")>
@@ -36,8 +18,8 @@ Public Class RegistrationLookupsTests
     <InlineData("OP_refhospital", "sWord={0}", "* CITY CLINIC|* RURAL CLINIC", "NoData")>
     <InlineData("OP_refdoctor", "rhcode=I6RH1&sWord={0}&DefaultDoctor=", "DR * FOX|DR * GRAY", "NoData")>
     Public Sub ListsTheMatchesHighlightedAndItsEmptyForm(ByVal reqType As String, ByVal query As String, ByVal expected As String, ByVal empty As String)
-        Assert.Equal(expected, Items(Call6(reqType, query, "quoll")))
-        Dim none As String = Call6(reqType, query, "zzqq")
+        Assert.Equal(expected, Site.Items(Site.SignedIn().Lookup(reqType, query, "quoll"), "quoll"))
+        Dim none As String = Site.SignedIn().Lookup(reqType, query, "zzqq")
         If empty = "NoData" Then
             Assert.Matches("^<Ul>\s*<li><a><span +id='spnError' style='color:red'>No Data Found</span></a><li>\s*</Ul>\s*$", none)
         Else
@@ -49,7 +31,7 @@ Public Class RegistrationLookupsTests
     Public Sub GetDoctorHonoursDepartmentAndFromPicksTheInsertFunction()
         Dim site As Site = Site.SignedIn()
         Dim byDept As String = site.Page("RG-GetDoctor", "mhCode", "H6", "searchval", "quoll", "dpcode", "I6DP1", "From", "KR")
-        Assert.Equal("DR * ADAMS", Items(byDept))
+        Assert.Equal("DR * ADAMS", Site.Items(byDept, "quoll"))
         Assert.Contains("InsertDoctor('DR QUOLL ADAMS','I6DO1','150.00','QUOLL CARDIOLOGY','I6DP1','C');", byDept)
         Assert.Contains("InsertDoctor2('DR QUOLL BAKER','I6DO2','200.00','QUOLL PAEDIATRICS','I6DP5','P');", site.Page("RG-GetDoctor", "mhCode", "H6", "searchval", "quoll", "dpcode", "", "From", "KR2"))
     End Sub
@@ -69,7 +51,7 @@ Public Class RegistrationLookupsTests
     <Fact>
     Public Sub ConsultingRoomsAreTheDoctorsOnThatWeekday()
         Dim site As Site = Site.SignedIn()
-        Assert.Equal("* ROOM TWO", Items(site.Page("RG-GetConRoom", "dodate", "05/03/2026", "MhCode", "H6", "opdccode", "I6OP1", "searchval", "quoll", "docode", "I6DO2")))
+        Assert.Equal("* ROOM TWO", Site.Items(site.Page("RG-GetConRoom", "dodate", "05/03/2026", "MhCode", "H6", "opdccode", "I6OP1", "searchval", "quoll", "docode", "I6DO2"), "quoll"))
         Assert.Equal("", site.Page("RG-GetConRoom", "dodate", "06/03/2026", "MhCode", "H6", "opdccode", "I6OP1", "searchval", "quoll", "docode", "I6DO1"))
     End Sub
 

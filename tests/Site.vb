@@ -22,6 +22,24 @@ Public Class Site
         Return Fetch("/OP/OPAjaxRequest.aspx" & query)
     End Function
 
+    ''' <summary>Calls the page with ReqType and a query of name=value pairs, the search word in place of {0}.</summary>
+    Public Function Lookup(ByVal reqType As String, ByVal query As String, ByVal word As String) As String
+        Dim pairs As New List(Of String)
+        For Each pair As String In String.Format(query, word).Split("&"c)
+            pairs.AddRange(pair.Split(New Char() {"="c}, 2))
+        Next
+        Return Page(reqType, pairs.ToArray())
+    End Function
+
+    ''' <summary>The visible text of each list item, in order, joined by |, the highlighted word shown as *.</summary>
+    Public Shared Function Items(ByVal body As String, ByVal word As String) As String
+        Dim found As New List(Of String)
+        For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(body, "<li><a href=[^>]*>(.*?)</a></li>")
+            found.Add(m.Groups(1).Value.Replace("<span style='color:red'>" & word & "</span>", "*"))
+        Next
+        Return String.Join("|", found)
+    End Function
+
     ''' <summary>Runs one SQL statement on the test database, whose port the test command exports as DB_PORT.</summary>
     Public Shared Sub Sql(ByVal statement As String)
         Dim info As New System.Diagnostics.ProcessStartInfo("mariadb", "--protocol=tcp -h 127.0.0.1 -u root cas -P " & Environment.GetEnvironmentVariable("DB_PORT") & " -e """ & statement & """") With {.UseShellExecute = False}
