@@ -28,18 +28,19 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The departments whose name holds the word that have an active doctor in the hospital.</summary>
         Public Function GetDoctorDepartments(ByVal mhCode As String, ByVal sWord As String) As DataTable
-            Return DataAccess.GetDataTable("SELECT P.DPC_DESC, P.DP_CODE, P.DPC_PTNOSTARTCHAR FROM DEPARTMENT P" & _
-                " WHERE UPPER(P.DPC_DESC) LIKE '%' || UPPER(@word) || '%'" & _
-                " AND EXISTS (SELECT 1 FROM DOCTOR D JOIN DOCTOR_MULTI M ON M.DO_CODE = D.DO_CODE AND M.MH_CODE = @mhCode" & _
-                " WHERE D.DP_CODE = P.DP_CODE AND D.DOC_STATUS = 'Y') ORDER BY P.DPC_DESC", "@word", sWord, "@mhCode", mhCode)
+            Return GetDepartments(mhCode, sWord, "")
         End Function
 
         ''' <summary>The departments whose name holds the word that have an active consulting doctor in the hospital.</summary>
         Public Function GetConsultDepartments(ByVal mhCode As String, ByVal sWord As String) As DataTable
+            Return GetDepartments(mhCode, sWord, " AND D.DOC_CONSULTING = 'Y'")
+        End Function
+
+        Private Function GetDepartments(ByVal mhCode As String, ByVal sWord As String, ByVal doctorCondition As String) As DataTable
             Return DataAccess.GetDataTable("SELECT P.DPC_DESC, P.DP_CODE, P.DPC_PTNOSTARTCHAR FROM DEPARTMENT P" & _
                 " WHERE UPPER(P.DPC_DESC) LIKE '%' || UPPER(@word) || '%'" & _
                 " AND EXISTS (SELECT 1 FROM DOCTOR D JOIN DOCTOR_MULTI M ON M.DO_CODE = D.DO_CODE AND M.MH_CODE = @mhCode" & _
-                " WHERE D.DP_CODE = P.DP_CODE AND D.DOC_STATUS = 'Y' AND D.DOC_CONSULTING = 'Y') ORDER BY P.DPC_DESC", "@word", sWord, "@mhCode", mhCode)
+                " WHERE D.DP_CODE = P.DP_CODE AND D.DOC_STATUS = 'Y'" & doctorCondition & ") ORDER BY P.DPC_DESC", "@word", sWord, "@mhCode", mhCode)
         End Function
 
         ''' <summary>The insurers whose name holds the word, served in the hospital when one is given.</summary>
