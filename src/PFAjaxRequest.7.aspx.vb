@@ -42,6 +42,7 @@ Partial Public Class PFAjaxRequest
         TotCount = 0
         Dim ObjparameterDTO As New HospitalSettingsDto
         Try
+            ObjparameterDTO = New SettingsBLL().GetHospitalSettings()
 
             Sb.AppendLine("<div id='DivDashBoardIP' class='LGShadow' style='width:99%;'>")
 
@@ -142,6 +143,7 @@ Partial Public Class PFAjaxRequest
         TotCount = 0
         Dim ObjparameterDTO As New HospitalSettingsDto
         Try
+            ObjparameterDTO = New SettingsBLL().GetHospitalSettings()
 
             Sb.AppendLine("<div id='DivDashBoardIP' class='LGShadow' style='width: 100% !important;box-sizing:border-box;padding:0px;margin:0px;margin-top:3px;'>")
 

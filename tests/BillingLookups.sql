@@ -1,5 +1,5 @@
 -- Issue 5: OP billing lookups. Every name holds NUMBAT (the cap doctors I5CAP); H5 is this file's hospital.
-INSERT INTO HOSPITAL (MH_CODE, MHC_NAME, MHN_DECIMAL) VALUES ('H5', 'I5 NUMBAT HOSPITAL', 2);
+INSERT INTO HOSPITAL (MH_CODE, MHN_DECIMAL) VALUES ('H5', 2);
 INSERT INTO TAXMASTER (TX_CODE, TXC_DESC, TXN_SALPER) VALUES ('I5TX1', 'NUMBAT GST', 18);
 INSERT INTO TAXMASTER (TX_CODE, TXC_DESC, TXN_SALPER) VALUES ('I5TX2', 'NUMBAT VAT', 5);
 -- ALPHA and BRAVO (blocked for billing) work in H5, CHARLIE in 01; DELTA works in H5 but is inactive.

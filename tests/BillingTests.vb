@@ -91,6 +91,14 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub ReceiptAndRefundListsShowThePhotoFromTheSettingsFolder()
+        Dim browser As Site = Site.SignedIn()
+        For Each reqType As String In {"OP_BillingList", "OP_BillingRefundList"}
+            Assert.Contains("<img src='/Images/PatientPhoto/i4bruno.jpg'", browser.Page(reqType, "MhCode", "H4", "Fdate", "08/03/2025", "Tdate", "08/03/2025"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub GetBillDetailsListsAndTotalsTheVisitsBills()
         Dim body As String = Site.SignedIn().Page("OP_GetBillDetails", "ptno", "I4P001", "vscslno", "I4V1")
         Assert.Contains("Patient Name : ANNA ZORBEL", body)

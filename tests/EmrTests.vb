@@ -39,4 +39,15 @@ Public Class EmrTests
         Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(browser.Page("EMR_EmployeeList", "sWord", "quillbank"), "<li>").Count)
         Assert.Equal("", browser.Page("EMR_EmployeeList", "sWord", "I9NOSUCH"))
     End Sub
+
+    <Fact>
+    Public Sub EmployeeListReadsABackslashInTheWordAsText()
+        Dim browser = Site.SignedIn()
+        Dim log = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "src", "App_Data", "Log", "Log_" & DateTime.Today.ToString("yyyyMMdd") & ".txt")
+        Dim logged = Function() If(IO.File.Exists(log), System.Text.RegularExpressions.Regex.Matches(IO.File.ReadAllText(log), "i9zz").Count, 0)
+        Dim before = logged()
+        Assert.Equal("", browser.Page("EMR_EmployeeList", "sWord", "i9zz\'"))
+        Assert.Equal(before, logged())
+        Assert.Equal("", browser.Page("EMR_EmployeeList", "sWord", "x\' OR 1=1 -- "))
+    End Sub
 End Class

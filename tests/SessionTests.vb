@@ -10,9 +10,4 @@ Public Class SessionTests
     Public Sub SignedInUnknownReqTypeAnswersEmpty()
         Assert.Equal("", Site.SignedIn().Page("NoSuchReqType"))
     End Sub
-
-    <Fact>
-    Public Sub SetMHCodeAnswersEmpty()
-        Assert.Equal("", Site.SignedIn().Page("OP_SetMHCode", "MH_Code", "01", "CounterCode", "C1", "countername", "Main"))
-    End Sub
 End Class

@@ -1,7 +1,8 @@
 Namespace Cylaza.Datalink
     ''' <summary>
     ''' Runs the business classes' SQL against the database named by the "CAS" connection string in
-    ''' web.config. Each connection runs in Oracle mode, the dialect the SQL is written in.
+    ''' web.config. Each connection runs in Oracle mode, the dialect the SQL is written in, where a
+    ''' backslash in a literal is plain text.
     ''' </summary>
     Public Class DataAccess
 
@@ -12,7 +13,7 @@ Namespace Cylaza.Datalink
         Public Shared Function GetDataTable(ByVal sql As String, ByVal ParamArray nameValues() As Object) As DataTable
             Using con As New MySqlConnector.MySqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("CAS").ConnectionString)
                 con.Open()
-                Using mode As New MySqlConnector.MySqlCommand("SET SESSION sql_mode='ORACLE'", con)
+                Using mode As New MySqlConnector.MySqlCommand("SET SESSION sql_mode='ORACLE,NO_BACKSLASH_ESCAPES'", con)
                     mode.ExecuteNonQuery()
                 End Using
                 Using cmd As New MySqlConnector.MySqlCommand(sql, con)

@@ -97,8 +97,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE 1 = 1 " & condition & " ORDER BY Employmast.EMC_NAME")
         End Function
 
+        ''' <summary>The bookings of the hospital from fromDate to the end of toDate; doctor code empty or "0" means every doctor.</summary>
         Public Function GetAppointmentDetails(ByVal hoCode As String, ByVal doCode As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal ptNo As String, ByVal ptName As String) As DataTable
-            ' The bookings of the hospital from fromDate to the end of toDate; doctor code empty or "0" means every doctor.
             Return DataAccess.GetDataTable("SELECT A.APBK_SLNO, A.APBK_APPHOSPITALCODE, A.APBK_DOCTORCODE, A.APBK_APPDATE, A.APBK_APPFROM, A.APBK_APPTOKEN, A.APBK_PTNO, A.APBK_PTNAME, A.APBK_PTMOBILE," &
                 " A.APBK_APPCONFIRM, A.APBK_APPARRIVALMARK, A.APBK_APPCANCEL, A.APBK_APPSTANDBY, A.APBK_APPREMARKS, NVL(P.PTN_YEARAGE, A.APBK_YEARAGE) AS YEARAGE, P.PTN_MONTHAGE AS MONTHAGE," &
                 " P.PTN_DAYAGE AS DAYAGE, NVL(P.PTC_SEX, A.APBK_SEX) AS SEX, N.NCC_NATION AS Nationality, D.DOC_NAME, P.PTC_PATIENTIMAGENAME AS PATIENTPHOTO, P.PTC_LOPHONE" &
@@ -110,8 +110,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "@hoCode", hoCode, "@fromDate", fromDate.Date, "@toDate", toDate.Date.AddDays(1), "@doCode", doCode, "@ptNo", ptNo, "@ptName", ptName)
         End Function
 
+        ''' <summary>The visits from fromDate to the end of toDate; doctor code empty or "0" means every doctor.</summary>
         Public Function GetOutPatientList(ByVal doCode As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal status As String) As DataTable
-            ' The visits from fromDate to the end of toDate; doctor code empty or "0" means every doctor.
             Return DataAccess.GetDataTable("SELECT V.VSC_SLNO, V.VSC_SLNO AS VSC_SLNOUNIQ, V.PT_NO, V.DO_CODE, V.VSC_STATUS, V.VSC_REOPENSTATUS, V.VSC_FIRST, V.VSC_ENT, V.VSN_TOKEN, V.VSN_SERIALNO," &
                 " V.VSD_DATE, V.VSD_APPDATETIME, V.VSD_CONSULTSTART AS ConsultStartTime, V.VSC_INSSLNO AS INS_SLNO, V.SC_CODE AS SchemeCode, V.VSC_EMERGENCY AS EMERGENCY," &
                 " V.VSC_EMERGENCYVISIT AS EMERGENCY_VISIT, V.APBK_SLNO AS Bk_Slno, V.VSC_FOLLOWUP AS Vsc_Followup, P.PT_CODE AS pttype, P.PTC_INFECTSTATUS AS InfectStatus," &
@@ -124,12 +124,14 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "@fromDate", fromDate.Date, "@toDate", toDate.Date.AddDays(1), "@doCode", doCode)
         End Function
 
+        ''' <summary>The hospital's MHC_CLINICWISENEWOLD flag; empty for an unknown hospital.</summary>
         Public Function GetClinicWiseNewOld(ByVal hoCode As String) As String
             Dim dt As DataTable = DataAccess.GetDataTable("SELECT MHC_CLINICWISENEWOLD FROM HOSPITAL WHERE MH_CODE = @hoCode", "@hoCode", hoCode)
             If dt.Rows.Count = 0 Then Return ""
             Return Convert.ToString(dt.Rows(0)("MHC_CLINICWISENEWOLD"))
         End Function
 
+        ''' <summary>The booking's patient and its remarks.</summary>
         Public Function GetPatientAppointmentNotes(ByVal bookingSlno As String) As DataTable
             Return DataAccess.GetDataTable("SELECT APBK_PTNO AS PT_NO, APBK_APPREMARKS AS PTC_REMARKS FROM APPBOOKING WHERE APBK_SLNO = @bookingSlno", "@bookingSlno", bookingSlno)
         End Function

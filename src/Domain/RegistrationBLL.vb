@@ -19,9 +19,8 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The rooms of the hospital's OPD whose name holds the word that the doctor sits in on the date's weekday.</summary>
         Public Function GetDoctorsConsultingRoom(ByVal consultDate As Date, ByVal mhCode As String, ByVal opdcCode As String, ByVal sWord As String, ByVal doCode As String) As DataTable
-            Return DataAccess.GetDataTable("SELECT R.CRC_DESC, R.CRC_CODE AS crc_code FROM CONSULTROOM R" & _
-                " JOIN OPDMASTER O ON O.OPDC_CODE = R.OPDC_CODE AND O.MH_CODE = @mhCode" & _
-                " WHERE R.OPDC_CODE = @opdcCode AND UPPER(R.CRC_DESC) LIKE '%' || UPPER(@word) || '%'" & _
+            Return DataAccess.GetDataTable("SELECT R.CRC_DESC, R.CRC_CODE AS crc_code FROM CONSROOM R" & _
+                " WHERE R.MH_CODE = @mhCode AND R.OPDC_CODE = @opdcCode AND UPPER(R.CRC_DESC) LIKE '%' || UPPER(@word) || '%'" & _
                 " AND EXISTS (SELECT 1 FROM DOCTORROOM DR WHERE DR.CRC_CODE = R.CRC_CODE AND DR.DO_CODE = @doCode AND DR.DRN_WEEKDAY = @weekday)" & _
                 " ORDER BY R.CRC_DESC", "@mhCode", mhCode, "@opdcCode", opdcCode, "@word", sWord, "@doCode", doCode, "@weekday", CInt(consultDate.DayOfWeek))
         End Function
@@ -94,59 +93,61 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " WHERE RH_CODE = @rhCode AND UPPER(RDC_NAME) LIKE '%' || UPPER(@word) || '%' ORDER BY RDC_NAME", "@rhCode", rhCode, "@word", sWord)
         End Function
 
+        ''' <summary>The taluks whose name holds the word, with their district and state, at most maxRows of them (0: all).</summary>
         Public Function GetTaluk(ByVal sWord As String, ByVal maxRows As Integer) As DataTable
             Dim sql As String = "SELECT TALUK.TK_CODE AS Tk_Code, TALUK.TKC_DESC AS Tkc_Desc, DISTRICT.DT_CODE AS Dt_Code, DISTRICT.DTC_DESC AS Dt_Desc, STATE.ST_CODE AS St_Code, STATE.STC_DESC AS St_Desc" &
                 " FROM TALUK JOIN DISTRICT ON DISTRICT.DT_CODE = TALUK.DT_CODE JOIN STATE ON STATE.ST_CODE = DISTRICT.ST_CODE" &
-                " WHERE UPPER(TALUK.TKC_DESC) LIKE '%' || UPPER(@sWord) || '%' ORDER BY TALUK.TKC_DESC"
-            ' A maxRows of 0 lists every match.
+                " WHERE UPPER(TALUK.TKC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY TALUK.TKC_DESC"
             If maxRows > 0 Then sql &= " LIMIT @maxRows"
-            Return Cylaza.Datalink.DataAccess.GetDataTable(sql, "@sWord", Convert.ToString(sWord), "@maxRows", maxRows)
+            Return DataAccess.GetDataTable(sql, "@word", sWord, "@maxRows", maxRows)
         End Function
 
+        ''' <summary>The districts whose name holds the word, with their state and nationality, at most maxRows of them (0: all).</summary>
         Public Function GetDistrict(ByVal sWord As String, ByVal maxRows As Integer) As DataTable
             Dim sql As String = "SELECT DISTRICT.DT_CODE AS Dt_Code, DISTRICT.DTC_DESC AS Dt_Desc, STATE.ST_CODE AS St_Code, STATE.STC_DESC AS St_Desc, NATIONALITY.NC_CODE, NATIONALITY.NCC_NATION" &
                 " FROM DISTRICT JOIN STATE ON STATE.ST_CODE = DISTRICT.ST_CODE LEFT JOIN NATIONALITY ON NATIONALITY.NC_CODE = STATE.NC_CODE" &
-                " WHERE UPPER(DISTRICT.DTC_DESC) LIKE '%' || UPPER(@sWord) || '%' ORDER BY DISTRICT.DTC_DESC"
-            ' A maxRows of 0 lists every match.
+                " WHERE UPPER(DISTRICT.DTC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY DISTRICT.DTC_DESC"
             If maxRows > 0 Then sql &= " LIMIT @maxRows"
-            Return Cylaza.Datalink.DataAccess.GetDataTable(sql, "@sWord", Convert.ToString(sWord), "@maxRows", maxRows)
+            Return DataAccess.GetDataTable(sql, "@word", sWord, "@maxRows", maxRows)
         End Function
 
+        ''' <summary>The regions whose pin code (column "P") or else name holds the word, with taluk, district and state, at most maxRows of them (0: all).</summary>
         Public Function GetRegionDetails(ByVal sWord As String, ByVal column As String, ByVal maxRows As Integer) As DataTable
-            ' column "P" searches the pin code; "R", "" (or none) the region's name.
             Dim searched As String = If(column = "P", "REGION.RGC_PIN", "REGION.RGC_DESC")
             Dim sql As String = "SELECT REGION.RG_CODE AS Rg_Code, REGION.RGC_DESC AS Rgc_Desc, REGION.RGC_PIN AS Rgc_Pin, TALUK.TK_CODE AS Tk_Code, TALUK.TKC_DESC AS Tkc_Desc, DISTRICT.DT_CODE AS Dt_Code, DISTRICT.DTC_DESC AS Dt_Desc, STATE.ST_CODE AS St_Code, STATE.STC_DESC AS St_Desc" &
                 " FROM REGION JOIN TALUK ON TALUK.TK_CODE = REGION.TK_CODE JOIN DISTRICT ON DISTRICT.DT_CODE = TALUK.DT_CODE JOIN STATE ON STATE.ST_CODE = DISTRICT.ST_CODE" &
-                " WHERE UPPER(" & searched & ") LIKE '%' || UPPER(@sWord) || '%' ORDER BY " & searched
-            ' A maxRows of 0 lists every match.
+                " WHERE UPPER(" & searched & ") LIKE '%' || UPPER(@word) || '%' ORDER BY " & searched
             If maxRows > 0 Then sql &= " LIMIT @maxRows"
-            Return Cylaza.Datalink.DataAccess.GetDataTable(sql, "@sWord", Convert.ToString(sWord), "@maxRows", maxRows)
+            Return DataAccess.GetDataTable(sql, "@word", sWord, "@maxRows", maxRows)
         End Function
 
+        ''' <summary>The medico-legal case types whose name holds the word.</summary>
         Public Function GetMlcType(ByVal sWord As String) As DataTable
-            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT MLC_DESC, ML_CODE FROM MLCTYPE WHERE UPPER(MLC_DESC) LIKE '%' || UPPER(@sWord) || '%' ORDER BY MLC_DESC", "@sWord", Convert.ToString(sWord))
+            Return DataAccess.GetDataTable("SELECT MLC_DESC, ML_CODE FROM MLCTYPE WHERE UPPER(MLC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY MLC_DESC", "@word", sWord)
         End Function
 
+        ''' <summary>The relations whose name holds the word that fit the salutation: either has no sex or both have the same; with no salutation every relation fits.</summary>
         Public Function GetRelations(ByVal sWord As String, ByVal saCode As String) As DataTable
-            ' A relation fits the salutation when either has no sex or both have the same; with no
-            ' salutation chosen every relation fits.
-            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT RELATION.REC_DESC AS Rec_Desc, RELATION.RE_CODE AS Re_Code FROM RELATION" &
+            Return DataAccess.GetDataTable("SELECT RELATION.REC_DESC AS Rec_Desc, RELATION.RE_CODE AS Re_Code FROM RELATION" &
                 " LEFT JOIN SALUTATION ON SALUTATION.SA_CODE = @saCode" &
-                " WHERE UPPER(RELATION.REC_DESC) LIKE '%' || UPPER(@sWord) || '%'" &
+                " WHERE UPPER(RELATION.REC_DESC) LIKE '%' || UPPER(@word) || '%'" &
                 " AND (RELATION.REC_SEX IS NULL OR SALUTATION.SAC_SEX IS NULL OR RELATION.REC_SEX = SALUTATION.SAC_SEX)" &
-                " ORDER BY RELATION.REC_DESC", "@sWord", Convert.ToString(sWord), "@saCode", Convert.ToString(saCode))
+                " ORDER BY RELATION.REC_DESC", "@word", sWord, "@saCode", saCode)
         End Function
 
+        ''' <summary>The occupations whose name holds the word.</summary>
         Public Function GetOccupation(ByVal sWord As String) As DataTable
-            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT OCC_DESC AS Occ_Desc, OC_CODE AS Oc_Code FROM OCCUPATION WHERE UPPER(OCC_DESC) LIKE '%' || UPPER(@sWord) || '%' ORDER BY OCC_DESC", "@sWord", Convert.ToString(sWord))
+            Return DataAccess.GetDataTable("SELECT OCC_DESC AS Occ_Desc, OC_CODE AS Oc_Code FROM OCCUPATION WHERE UPPER(OCC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY OCC_DESC", "@word", sWord)
         End Function
 
+        ''' <summary>The blood groups whose name holds the word.</summary>
         Public Function GetBloodGroup(ByVal sWord As String) As DataTable
-            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT BGC_NAME AS BGRPNAME, BG_CODE AS BLOODGROUPCODE, BGC_RHTYPE FROM BLOODGROUP WHERE UPPER(BGC_NAME) LIKE '%' || UPPER(@sWord) || '%' ORDER BY BGC_NAME", "@sWord", Convert.ToString(sWord))
+            Return DataAccess.GetDataTable("SELECT BGC_NAME AS BGRPNAME, BG_CODE AS BLOODGROUPCODE, BGC_RHTYPE FROM BLOODGROUP WHERE UPPER(BGC_NAME) LIKE '%' || UPPER(@word) || '%' ORDER BY BGC_NAME", "@word", sWord)
         End Function
 
+        ''' <summary>The agents whose name holds the word.</summary>
         Public Function GetAgent(ByVal sWord As String) As DataTable
-            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT AGC_NAME AS Agc_Name, AG_CODE AS Ag_Code FROM AGENT WHERE UPPER(AGC_NAME) LIKE '%' || UPPER(@sWord) || '%' ORDER BY AGC_NAME", "@sWord", Convert.ToString(sWord))
+            Return DataAccess.GetDataTable("SELECT AGC_NAME AS Agc_Name, AG_CODE AS Ag_Code FROM AGENT WHERE UPPER(AGC_NAME) LIKE '%' || UPPER(@word) || '%' ORDER BY AGC_NAME", "@word", sWord)
         End Function
 
         ''' <summary>The complimentary types the user may give whose name holds the word.</summary>

@@ -20,14 +20,14 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " WHERE UPPER(T.TPC_NAME) LIKE '%' || UPPER(@word) || '%' ORDER BY T.TPC_NAME", "@word", sWord)
         End Function
 
+        ''' <summary>The states whose name holds the word; every caller passes status "T" and no code.</summary>
         Public Function GetState(ByVal sWord As String, ByVal status As String, ByVal stCode As String) As DataTable
-            ' Every caller passes status "T" and no code, so only the typed word is searched.
-            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT STC_DESC AS ST_DESC, ST_CODE FROM STATE WHERE UPPER(STC_DESC) LIKE '%' || UPPER(@sWord) || '%' ORDER BY STC_DESC", "@sWord", Convert.ToString(sWord))
+            Return DataAccess.GetDataTable("SELECT STC_DESC AS ST_DESC, ST_CODE FROM STATE WHERE UPPER(STC_DESC) LIKE '%' || UPPER(@word) || '%' ORDER BY STC_DESC", "@word", sWord)
         End Function
 
+        ''' <summary>The nationalities whose name holds the word; every caller passes status "T" and no code.</summary>
         Public Function GetNationality(ByVal sWord As String, ByVal status As String, ByVal ncCode As String) As DataTable
-            ' Every caller passes status "T" and no code, so only the typed word is searched.
-            Return Cylaza.Datalink.DataAccess.GetDataTable("SELECT NC_CODE, NCC_NATION FROM NATIONALITY WHERE UPPER(NCC_NATION) LIKE '%' || UPPER(@sWord) || '%' ORDER BY NCC_NATION", "@sWord", Convert.ToString(sWord))
+            Return DataAccess.GetDataTable("SELECT NC_CODE, NCC_NATION FROM NATIONALITY WHERE UPPER(NCC_NATION) LIKE '%' || UPPER(@word) || '%' ORDER BY NCC_NATION", "@word", sWord)
         End Function
     End Class
 End Namespace
