@@ -31,7 +31,7 @@ Partial Class PFAjaxRequest
                 stinsHTML.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In objds.Rows
-                stinsHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertInsurance(" & "'" & dr("in_CODE") & "'" & "," & "'" & dr("inC_DESC") & "'" & "," & "'" & dr("ONLVALIDTN") & "'" & "," & "'" & dr("INC_COPAYDED_SPLIT") & "'" & "," & "'" & dr("INC_MEMIDFORMAT") & "'" & "," & "'" & dr("CUC_NAME") & "'" & "," & "'" & dr("CU_CODE") & "'" & ");" + Chr(34) & ">" & Regex.Replace(dr("inC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                stinsHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertInsurance(" & "'" & JsArg(dr("in_CODE")) & "'" & "," & "'" & JsArg(dr("inC_DESC")) & "'" & "," & "'" & JsArg(dr("ONLVALIDTN")) & "'" & "," & "'" & JsArg(dr("INC_COPAYDED_SPLIT")) & "'" & "," & "'" & JsArg(dr("INC_MEMIDFORMAT")) & "'" & "," & "'" & JsArg(dr("CUC_NAME")) & "'" & "," & "'" & JsArg(dr("CU_CODE")) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("inC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If objds.Rows.Count > 0 Then
                 stinsHTML.AppendLine("</Ul>")
@@ -53,7 +53,7 @@ Partial Class PFAjaxRequest
                 stTpaHTML.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In objds.Rows
-                stTpaHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertTPANametop(" & "'" & dr("TPACode") & "'" & "," & "'" & dr("TPAName") & "'" & "," & "'" & dr("SCHEME") & "'" & "," & "'" & dr("TPASchemeCode") & "'" & ");" & Chr(34) & ">" & Regex.Replace(dr("TPAName").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                stTpaHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertTPANametop(" & "'" & JsArg(dr("TPACode")) & "'" & "," & "'" & JsArg(dr("TPAName")) & "'" & "," & "'" & JsArg(dr("SCHEME")) & "'" & "," & "'" & JsArg(dr("TPASchemeCode")) & "'" & ");" & Chr(34) & ">" & HighlightMatch(dr("TPAName").ToString(), sWord) & "</a></li>")
             Next
             If objds.Rows.Count > 0 Then
                 stTpaHTML.AppendLine("</Ul>")
@@ -75,7 +75,7 @@ Partial Class PFAjaxRequest
                 stinsHTML.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In objds.Rows
-                stinsHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertInsurancetop(" & "'" & dr("in_CODE") & "'" & "," & "'" & dr("inC_DESC") & "'" & "," & "'" & dr("ONLVALIDTN") & "'" & "," & "'" & dr("INC_COPAYDED_SPLIT") & "'" & "," & "'" & dr("INC_MEMIDFORMAT") & "'" & ");" + Chr(34) & ">" & Regex.Replace(dr("inC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                stinsHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertInsurancetop(" & "'" & JsArg(dr("in_CODE")) & "'" & "," & "'" & JsArg(dr("inC_DESC")) & "'" & "," & "'" & JsArg(dr("ONLVALIDTN")) & "'" & "," & "'" & JsArg(dr("INC_COPAYDED_SPLIT")) & "'" & "," & "'" & JsArg(dr("INC_MEMIDFORMAT")) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("inC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If objds.Rows.Count > 0 Then
                 stinsHTML.AppendLine("</Ul>")
@@ -98,7 +98,7 @@ Partial Class PFAjaxRequest
                 stinsHTML.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In objds.Rows
-                stinsHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertInsurancetop(" & "'" & dr("in_CODE") & "'" & "," & "'" & dr("inC_DESC") & "'" & "," & "'" & dr("ONLVALIDTN") & "'" & "," & "'" & dr("INC_COPAYDED_SPLIT") & "'" & "," & "'" & dr("INC_MEMIDFORMAT") & "'" & ");" + Chr(34) & ">" & Regex.Replace(dr("inC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                stinsHTML.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertInsurancetop(" & "'" & JsArg(dr("in_CODE")) & "'" & "," & "'" & JsArg(dr("inC_DESC")) & "'" & "," & "'" & JsArg(dr("ONLVALIDTN")) & "'" & "," & "'" & JsArg(dr("INC_COPAYDED_SPLIT")) & "'" & "," & "'" & JsArg(dr("INC_MEMIDFORMAT")) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("inC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If objds.Rows.Count > 0 Then
                 stinsHTML.AppendLine("</Ul>")
@@ -125,7 +125,7 @@ Partial Class PFAjaxRequest
             End If
 
             For Each dr As DataRow In objds.Rows
-                sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertPolicyNametop(" & "'" & dr("PO_CODE") & "'" & "," & "'" & dr("POC_NAME") & "'" & "," & "'" & dr("PO_COPAYFORALL") & "'" & ");" & Chr(34) & ">" & Regex.Replace(dr("POC_NAME").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertPolicyNametop(" & "'" & JsArg(dr("PO_CODE")) & "'" & "," & "'" & JsArg(dr("POC_NAME")) & "'" & "," & "'" & JsArg(dr("PO_COPAYFORALL")) & "'" & ");" & Chr(34) & ">" & HighlightMatch(dr("POC_NAME").ToString(), sWord) & "</a></li>")
             Next
             If objds.Rows.Count > 0 Then
                 sthtml.AppendLine("</Ul>")
@@ -147,12 +147,12 @@ Partial Class PFAjaxRequest
             If Not objds Is Nothing AndAlso objds.Rows.Count > 0 Then
                 sthtml.AppendLine("<Ul>")
                 For Each dr As DataRow In objds.Rows
-                    sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:Insertrefhospital(" & "'" & dr("RHC_DESC") & "'" & "," & "'" & dr("RH_CODE") & "'" & ");" + Chr(34) & ">" & Regex.Replace(dr("RHC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:Insertrefhospital(" & "'" & JsArg(dr("RHC_DESC")) & "'" & "," & "'" & JsArg(dr("RH_CODE")) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("RHC_DESC").ToString(), sWord) & "</a></li>")
                 Next
                 sthtml.AppendLine("</Ul>")
             Else
                 sthtml.AppendLine("<Ul>")
-                sthtml.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a><li>")
+                sthtml.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a></li>")
                 sthtml.AppendLine("</Ul>")
             End If
             Response.Write(sthtml.ToString())
@@ -176,13 +176,13 @@ Partial Class PFAjaxRequest
             If Not objds Is Nothing AndAlso objds.Rows.Count > 0 Then
                 sthtml.AppendLine("<Ul>")
                 For Each dr As DataRow In objds.Rows
-                    sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:Insertrefdoctor(" & "'" & dr("DOC_NAME") & "'" & "," & "'" & dr("DO_CODE") & "'" & ");" + Chr(34) & ">" & Regex.Replace(dr("DOC_NAME").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:Insertrefdoctor(" & "'" & JsArg(dr("DOC_NAME")) & "'" & "," & "'" & JsArg(dr("DO_CODE")) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("DOC_NAME").ToString(), sWord) & "</a></li>")
                 Next
                 sthtml.AppendLine("</Ul>")
             Else
                 If Request("ManualRefDr") <> "Y" Then
                     sthtml.AppendLine("<Ul>")
-                    sthtml.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a><li>")
+                    sthtml.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a></li>")
                     sthtml.AppendLine("</Ul>")
                 End If
 
@@ -204,7 +204,7 @@ Partial Class PFAjaxRequest
                 sthtml.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In objds.Rows
-                sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertTextDoctor(" & "'" + dr("DOC_NAME").ToString.Replace("'", "\'") & "'" & "," & "'" & dr("DO_CODE") & "'" & "," & "'" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(id)) & "'" & ");" + Chr(34) & ">" & Regex.Replace(dr("DOC_NAME").ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + Server.HtmlEncode(seachval) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertTextDoctor(" & "'" + JsArg(dr("DOC_NAME")) & "'" & "," & "'" & JsArg(dr("DO_CODE")) & "'" & "," & "'" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(id)) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("DOC_NAME").ToString(), seachval) & "</a></li>")
             Next
             If objds.Rows.Count > 0 Then
                 sthtml.AppendLine("</Ul>")

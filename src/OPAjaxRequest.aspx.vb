@@ -644,7 +644,7 @@ Partial Public Class PFAjaxRequest
                                 Else
                                     visitDate = "data-apbkslno='" & objrow("APBK_SLNO") & "' "
                                     ''-----------------------------Cancel visit  button ------------------------------
-                                    If CType(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And _GenFun.GetDateString(objrow("APBK_APPDATE"), "dd/MM/yyyy") <= _GenFun.GetDateString(Date.Today, "dd/MM/yyyy") Then
+                                    If CType(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And _GenFun.GetDateString(objrow("APBK_APPDATE"), "yyyy/MM/dd") <= _GenFun.GetDateString(Date.Today, "yyyy/MM/dd") Then
                                         ' The cancel button requires the ALLOW_CANCEL_VISIT right.
                                         ' It carries only the booking serial number, unlike the
                                         ' arrival button, which carries the full set of booking
@@ -724,7 +724,7 @@ Partial Public Class PFAjaxRequest
                             _objstr.AppendLine("<span class='SpDr'>Dr. " + EncodeCell(_dtdr.Rows(0)("DOC_NAME").ToString()) + "</span><br/>")
                             _objstr.AppendLine("<span class='SpPatient' title='" + EncodeCell(_dtpat.Rows(0)("SAC_DESC").ToString()) + "." + EncodeCell(_dtpat.Rows(0)("PTC_PTNAME").ToString()) + "'>" + EncodeCell(_dtpat.Rows(0)("SAC_DESC").ToString()) + "." + EncodeCell(_dtpat.Rows(0)("PTC_PTNAME").ToString()) + "</span>")
                             _objstr.AppendLine("<input id='roomcodehidden' type='hidden' runat='server' value='" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_CODE")) + "'/>")
-                            _objstr.AppendLine("<input id='vschidden' type='hidden' runat='server' value='" + _dt_session.Rows(0)("VSC_SLNO") + "'/>")
+                            _objstr.AppendLine("<input id='vschidden' type='hidden' runat='server' value='" + EncodeCell(_dt_session.Rows(0)("VSC_SLNO")) + "'/>")
                             _objstr.AppendLine("<input id='roomdeschidden' type='hidden' runat='server' value='" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_DESC")) + "'/><br/>")
                             _objstr.AppendLine("<img id='releasebtn' title='Release Room' type='button' runat='server' src='../img/Refresh.png' />")
 
@@ -827,12 +827,12 @@ Partial Public Class PFAjaxRequest
                 _objstr.AppendLine("     <div class='SummaryMain'>                                        ")
                 ' Each summary figure is a separate DataTable.Select over the full outpatient
                 ' list. These figures are not taken from the table rows counted above.
-                Ttl_Patients = _dtOP.Select("VSC_STATUS in ('V','A','P')").Count()
+                Ttl_Patients = _dtOP.Select("VSC_STATUS in ('A','P')").Count()
                 _objstr.AppendLine("     <div class='SummaryMain'>                                        ")
                 _objstr.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & Ttl_Patients & "</div>")
                 _objstr.AppendLine("         <div class='SummaryNote'>Pending Outpatients</div>           ")
                 _objstr.AppendLine("     </div> ")
-                Ttl_Patients = _dtOP.Select("VSC_STATUS in ('C','O')").Count()
+                Ttl_Patients = _dtOP.Select("VSC_STATUS in ('V','C','O')").Count()
                 _objstr.AppendLine("     <div class='SummaryMain'>                                        ")
                 _objstr.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & Ttl_Patients & "</div>")
                 _objstr.AppendLine("         <div class='SummaryNote'>Consulted Outpatients</div>           ")

@@ -123,7 +123,7 @@ Partial Class PFAjaxRequest
                 ptNo = oPatientBll.PatientNumberConvert(ptNo.Trim())
                 StrWhere = StrWhere & " and OPBILLMAST.PT_NO Like ('%" & ptNo.Replace("'", "''") & "%')  "
             End If
-            If ptName.ToString.Trim.Length > 0 And ptNo.ToString <> "0" Then
+            If ptName.ToString.Trim.Length > 0 And ptName.ToString <> "0" Then
                 ' Only the search text is upper-cased; PTC_PTNAME is compared as stored.
                 StrWhere = StrWhere & " and PATIENT.PTC_PTNAME Like Upper('%" & ptName.Replace("'", "''") & "%')  "
             End If
@@ -196,8 +196,8 @@ Partial Class PFAjaxRequest
                         ' null date gives an empty string, which throws and ends the whole search.
                         html.AppendLine("<td>" & CDate(dr.Item("OPD_DATE").ToString()).ToString("dd/MM/yyyy") & " <input id='vscslno' type='hidden'  data-vscslno='" & HtmlText(dr.Item("OP_VISTNO")) & "' class ='noclass' /></td>")
                         html.AppendLine("<td>" & HtmlText(dr.Item("OP_NO")) & " <input id='opcslno' type='hidden'  data-opcslno='" & HtmlText(dr.Item("OPC_SLNO")) & "' class ='noclass' value='" & HtmlText(dr.Item("OPC_SLNO")) & "' />   </td>")
-                        ' Codes not listed here, and nulls, write no cell, so that row has one
-                        ' cell fewer than the header.
+                        ' Codes not listed here, and nulls, write an empty cell, so the row keeps
+                        ' the header's columns.
                         If IsDBNull(dr.Item("OPC_CACR")) = False Then
                             Select Case dr.Item("OPC_CACR").ToString()
                                 Case "O"
@@ -208,7 +208,13 @@ Partial Class PFAjaxRequest
                                     html.AppendLine("<td> Credit </td>")
                                 Case "M"
                                     html.AppendLine("<td> Complimentary </td>")
+                                Case "I"
+                                    html.AppendLine("<td> Inpatient Credit </td>")
+                                Case Else
+                                    html.AppendLine("<td></td>")
                             End Select
+                        Else
+                            html.AppendLine("<td></td>")
                         End If
                         html.AppendLine("<td>" & HtmlText(dr.Item("PT_NO")) & "</td>")
                         html.AppendLine("<td style='  text-overflow: ellipsis;max-width: 150px;'  class='TAL'>" & HtmlText(dr.Item("SAC_ALIAS").ToString().Replace(".", "")) & ". " & HtmlText(dr.Item("PTC_PTNAME")) & "</td>")
@@ -312,8 +318,11 @@ Partial Class PFAjaxRequest
                                     html.AppendLine("<td> Complimentary </td>")
                                 Case "I"
                                     html.AppendLine("<td> Inpatient Credit </td>")
+                                Case Else
+                                    html.AppendLine("<td></td>")
                             End Select
-
+                        Else
+                            html.AppendLine("<td></td>")
                         End If
                         html.AppendLine("<td style='width:5px'></td>")
                         html.AppendLine("<td>" & HtmlText(dr.Item("PT_NO")) & "</td>")

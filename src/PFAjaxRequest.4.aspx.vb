@@ -275,11 +275,11 @@ Partial Class PFAjaxRequest
             dtOPListFilterCompleted = objPatientSBLL.GetFeedBackList(Session("UserCode"), currentdate, dtToDate, Type, Status, "", "NoFilter", " A.DISC_DATE is null")
             If Type = "O" Then
 
-                sb.AppendLine("   <h1>Pending  <span class='SelList'>Out Patient</span> Feedbacks ")
+                sb.AppendLine("   <h1>Completed <span class='SelList'>Out Patient</span> Feedbacks ")
                 sb.AppendLine("</h1>")
 
             ElseIf Type = "I" Then
-                sb.AppendLine("   <h1>Pending <span class='SelList'>In Patient</span> Feedbacks ")
+                sb.AppendLine("   <h1>Completed <span class='SelList'>In Patient</span> Feedbacks ")
                 sb.AppendLine("<span  style='background: #267397;float: right;margin-top: 5px;width: 180px;margin-right: 220px;text-transform: capitalize;' class='SubTitle'> <input type='checkbox' " & IIf(chkCompleted = "Y", "checked", "") & " id='chkDiscCmpltd'  style='margin-bottom: 4px;margin-right: 2px;'><label id='spanchkDiscCmpltd'> include Non-Discharged </label></span>")
 
                 sb.AppendLine("</h1>")

@@ -129,7 +129,7 @@ Partial Class PFAjaxRequest
                 ' Unlike the other lookups, an empty result here still returns a list holding a
                 ' single red "No Data Found" item.
                 sbuser.AppendLine("<Ul>")
-                sbuser.AppendLine("<li><a><span  id='spnError' style='color:red'>No Data Found</span></a><li>")
+                sbuser.AppendLine("<li><a><span  id='spnError' style='color:red'>No Data Found</span></a></li>")
                 sbuser.AppendLine("</Ul>")
             End If
 

@@ -272,7 +272,7 @@ Partial Public Class PFAjaxRequest
                 SB.AppendLine("<Ul>")
             ElseIf DT.Rows.Count = 0 And sWord = "" Then
                 SB.AppendLine("<Ul>")
-                SB.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a><li>")
+                SB.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a></li>")
                 SB.AppendLine("</Ul>")
             End If
             For Each DR In DT.Rows
@@ -308,7 +308,7 @@ Partial Public Class PFAjaxRequest
                 SB.AppendLine("</Ul>")
             Else
                 SB.AppendLine("<Ul>")
-                SB.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a><li>")
+                SB.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a></li>")
                 SB.AppendLine("</Ul>")
             End If
 

@@ -26,9 +26,9 @@ Partial Class PFAjaxRequest
 
             For Each r As DataRow In dtDoctors.Rows
                 If Not String.IsNullOrEmpty(sctrlId) Then
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & r("DPC_DESC").ToString().Replace("'", "\'").ToUpper() & "','" & r("DP_CODE") & "','" & r("DPC_PTNOSTARTCHAR") & "','" & sctrlId & "');"">" & Text.RegularExpressions.Regex.Replace(r("DPC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(r("DPC_DESC").ToString().ToUpper()) & "','" & JsArg(r("DP_CODE")) & "','" & JsArg(r("DPC_PTNOSTARTCHAR")) & "','" & JsArg(sctrlId) & "');"">" & HighlightMatch(r("DPC_DESC").ToString(), sWord) & "</a></li>")
                 Else
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & r("DPC_DESC").ToString().Replace("'", "\'").ToUpper() & "','" & r("DP_CODE") & "','" & r("DPC_PTNOSTARTCHAR") & "');"">" & Text.RegularExpressions.Regex.Replace(r("DPC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(r("DPC_DESC").ToString().ToUpper()) & "','" & JsArg(r("DP_CODE")) & "','" & JsArg(r("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatch(r("DPC_DESC").ToString(), sWord) & "</a></li>")
                 End If
 
             Next
@@ -60,11 +60,11 @@ Partial Class PFAjaxRequest
 
             For Each r As DataRow In dtDoctors.Rows
                 If sFrom.Trim = "KR" Then
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & r("DPC_DESC").ToString().Replace("'", "\'").ToUpper() & "','" & r("DP_CODE") & "','" & r("DPC_PTNOSTARTCHAR") & "');"">" & Text.RegularExpressions.Regex.Replace(r("DPC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(r("DPC_DESC").ToString().ToUpper()) & "','" & JsArg(r("DP_CODE")) & "','" & JsArg(r("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatch(r("DPC_DESC").ToString(), sWord) & "</a></li>")
                 ElseIf sFrom.Trim = "KR2" Then
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment2('" & r("DPC_DESC").ToString().Replace("'", "\'").ToUpper() & "','" & r("DP_CODE") & "','" & r("DPC_PTNOSTARTCHAR") & "');"">" & Text.RegularExpressions.Regex.Replace(r("DPC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment2('" & JsArg(r("DPC_DESC").ToString().ToUpper()) & "','" & JsArg(r("DP_CODE")) & "','" & JsArg(r("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatch(r("DPC_DESC").ToString(), sWord) & "</a></li>")
                 Else
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & r("DPC_DESC").ToString().Replace("'", "\'").ToUpper() & "','" & r("DP_CODE") & "','" & r("DPC_PTNOSTARTCHAR") & "');"">" & Text.RegularExpressions.Regex.Replace(r("DPC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(r("DPC_DESC").ToString().ToUpper()) & "','" & JsArg(r("DP_CODE")) & "','" & JsArg(r("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatch(r("DPC_DESC").ToString(), sWord) & "</a></li>")
                 End If
             Next
 
@@ -95,7 +95,7 @@ Partial Class PFAjaxRequest
             End If
 
             For Each r As DataRow In dtInsurance.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInsurance('" & r("in_CODE") & "','" & r("inC_DESC") & "','" & r("ONLVALIDTN") & "','" & r("INC_COPAYDED_SPLIT") & "','" & r("INC_MEMIDFORMAT") & "','" & r("CUC_NAME") & "','" & r("CU_CODE") & "');"">" & Text.RegularExpressions.Regex.Replace(r("inC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInsurance('" & JsArg(r("in_CODE")) & "','" & JsArg(r("inC_DESC")) & "','" & JsArg(r("ONLVALIDTN")) & "','" & JsArg(r("INC_COPAYDED_SPLIT")) & "','" & JsArg(r("INC_MEMIDFORMAT")) & "','" & JsArg(r("CUC_NAME")) & "','" & JsArg(r("CU_CODE")) & "');"">" & HighlightMatch(r("inC_DESC").ToString(), sWord) & "</a></li>")
             Next
 
             If dtInsurance.Rows.Count > 0 Then
@@ -125,7 +125,7 @@ Partial Class PFAjaxRequest
             End If
 
             For Each r As DataRow In dtScheme.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertScheme('" & r("SC_CODE") & "','" & r("SCC_DESC") & "');"">" & Text.RegularExpressions.Regex.Replace(r("SCC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertScheme('" & JsArg(r("SC_CODE")) & "','" & JsArg(r("SCC_DESC")) & "');"">" & HighlightMatch(r("SCC_DESC").ToString(), sWord) & "</a></li>")
             Next
 
             If dtScheme.Rows.Count > 0 Then
@@ -154,7 +154,7 @@ Partial Class PFAjaxRequest
             End If
 
             For Each r As DataRow In dtinOrganisation.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertinOrganisation('" & r("ORGANISATIONCODE") & "','" & r("ORGANISATION") & "');"">" & Text.RegularExpressions.Regex.Replace(r("ORGANISATION").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertinOrganisation('" & JsArg(r("ORGANISATIONCODE")) & "','" & JsArg(r("ORGANISATION")) & "');"">" & HighlightMatch(r("ORGANISATION").ToString(), sWord) & "</a></li>")
             Next
 
             If dtinOrganisation.Rows.Count > 0 Then
@@ -214,7 +214,7 @@ Partial Class PFAjaxRequest
                     sb.AppendLine("<td  class='TAL'>Credit</td>")
                 End If
                 sb.AppendLine("<td  class='TAL'>" & r1("PT_NO") & "</td>")
-                sb.AppendLine("<td  class='TAL'>" & r1("SAC_ALIAS") & " " & r1("PTC_PTNAME") & "</td>")
+                sb.AppendLine("<td  class='TAL'>" & HtmlText(r1("SAC_ALIAS")) & " " & HtmlText(r1("PTC_PTNAME")) & "</td>")
                 sb.AppendLine("<td class='TAR W10' >" & FormatNumber(r1("RON_NETAMT"), CInt(decimalCount)) & "</td>")
                 If r1("ROC_CANCEL").ToString() = "C" Then
                     sb.AppendLine("<td class='TAL' style='color:red ;padding-left:10px'>Cancelled</td>")

@@ -119,7 +119,7 @@ Partial Public Class PFAjaxRequest
                     Else
                         StrListCount.AppendLine("<img src='" & hospset.WebImagePath & "/PatientPhoto/" & dr("PATIENTPHOTO") & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                     End If
-                    StrListCount.AppendLine(dr("fb_AliasName").ToString().Replace(".", "") & ". " & dr("fb_PtName") & "</td>")
+                    StrListCount.AppendLine(HtmlText(dr("fb_AliasName").ToString().Replace(".", "")) & ". " & HtmlText(dr("fb_PtName")) & "</td>")
 
                     'Change on 09/07-2014 - Begin
                     Dim sAge As String = ""
@@ -287,7 +287,7 @@ Partial Public Class PFAjaxRequest
                 strList.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                strList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & dr("EMPNAME").ToString.Replace("'", "\'") & "','" & dr("EMPCODE") & "');"">" & HighlightMatch(dr("EMPNAME").ToString, sWord) & "</a></li>")
+                strList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & JsArg(dr("EMPNAME")) & "','" & JsArg(dr("EMPCODE")) & "');"">" & HighlightMatch(dr("EMPNAME").ToString, sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 strList.AppendLine("</Ul>")
@@ -319,7 +319,7 @@ Partial Public Class PFAjaxRequest
                 strList.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                strList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOption('" & dr("PFC_OPTION").ToString.Replace("'", "\'") & "','" & dr("PFOP_SLNO") & "');"">" & HighlightMatch(dr("PFC_OPTION").ToString, sWord) & "</a></li>")
+                strList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOption('" & JsArg(dr("PFC_OPTION")) & "','" & JsArg(dr("PFOP_SLNO")) & "');"">" & HighlightMatch(dr("PFC_OPTION").ToString, sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 strList.AppendLine("</Ul>")

@@ -45,15 +45,15 @@ Partial Public Class PFAjaxRequest
             End If
 
             sb.AppendLine("style='padding: 4px;border-color: rgb(168, 168, 168);margin-bottom: 5px;height:88px;float:left; margin-right:10px' align='middle'>")
-            sb.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & dt.Rows(0).Item("PT_NO") & "</div>")
-            sb.AppendLine("  <div id='lblPatName' style='font-weight: bold;color: rgb(11, 172, 248);'>" & StrConv(dt.Rows(0).Item("PTC_TITLE").ToString.Replace(".", "") & ". " & dt.Rows(0).Item("PTC_PTNAME"), VbStrConv.ProperCase) & " </div>")
+            sb.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & HtmlText(dt.Rows(0).Item("PT_NO")) & "</div>")
+            sb.AppendLine("  <div id='lblPatName' style='font-weight: bold;color: rgb(11, 172, 248);'>" & HtmlText(StrConv(dt.Rows(0).Item("PTC_TITLE").ToString.Replace(".", "") & ". " & dt.Rows(0).Item("PTC_PTNAME"), VbStrConv.ProperCase)) & " </div>")
             If Not IsDBNull(dt.Rows(0).Item("PTD_DOB")) Then
                 sb.AppendLine(" <div id='lblPatDOB'>" & GetGender((dt.Rows(0).Item("PTC_SEX"))) & ", " & objCom.GetDateString(dt.Rows(0).Item("PTD_DOB"), "dd/MM/yyyy") & "</div>")
             Else
                 sb.AppendLine(" <div id='lblPatDOB'>" & GetGender((dt.Rows(0).Item("PTC_SEX"))) & "</div>")
             End If
             sb.AppendLine(" <div id='lblPatAge'>" & sPatAge & "</div>")
-            sb.AppendLine("<div id='lblPatContact' style=''>" & dt.Rows(0).Item("PTC_MOBILE").ToString & "</div>   ")
+            sb.AppendLine("<div id='lblPatContact' style=''>" & HtmlText(dt.Rows(0).Item("PTC_MOBILE")) & "</div>   ")
             sb.AppendLine(" </div>")
             If Not IsDBNull(dt.Rows(0).Item("PatientPhoto")) Then
                 sb.AppendLine("<div id='divPatientToolBar'>")
@@ -92,13 +92,13 @@ Partial Public Class PFAjaxRequest
                 strTempDrg.AppendLine("<Ul>")
 
                 For Each dRow As DataRow In dtDrg.Rows
-                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertSession('" & dRow("CSC_DESC") & "','" & dRow("CS_CODE") & "');" & Chr(34) & ">" & Regex.Replace(dRow("CSC_DESC").ToString, SearchVal.Replace(".", "\."), "<span style='color:red'>" & System.Web.HttpUtility.HtmlEncode(SearchVal) & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertSession('" & JsArg(dRow("CSC_DESC")) & "','" & JsArg(dRow("CS_CODE")) & "');" & Chr(34) & ">" & HighlightMatch(dRow("CSC_DESC").ToString, SearchVal) & "</a></li>")
 
                 Next
                 strTempDrg.AppendLine("</Ul>")
             Else
                 strTempDrg.AppendLine("<Ul>")
-                strTempDrg.AppendLine("<li>" & "<a><span  id='spnError' style='color:red'>No Data Found</span></a><li>")
+                strTempDrg.AppendLine("<li>" & "<a><span  id='spnError' style='color:red'>No Data Found</span></a></li>")
 
                 strTempDrg.AppendLine("</Ul>")
             End If
@@ -125,11 +125,11 @@ Partial Public Class PFAjaxRequest
 
             For Each dRow As DataRow In dtDrg.Rows
                 If sFrom.Trim = "KR" Then
-                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDoctor('" & dRow("DOC_NAME").ToString.Replace("'", "\'").ToUpper & "','" & dRow("DO_CODE") & "','" & dRow("docregfee") & "','" & dRow("dpc_desc") & "','" & dRow("DP_CODE") & "','" & dRow("DPC_PTNOSTARTCHAR") & "');" & Chr(34) & ">" & Regex.Replace(dRow("DOC_NAME").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" & System.Web.HttpUtility.HtmlEncode(sWord) & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDoctor('" & JsArg(dRow("DOC_NAME").ToString.ToUpper) & "','" & JsArg(dRow("DO_CODE")) & "','" & JsArg(dRow("docregfee")) & "','" & JsArg(dRow("dpc_desc")) & "','" & JsArg(dRow("DP_CODE")) & "','" & JsArg(dRow("DPC_PTNOSTARTCHAR")) & "');" & Chr(34) & ">" & HighlightMatch(dRow("DOC_NAME").ToString, sWord) & "</a></li>")
                 ElseIf sFrom.Trim = "KR2" Then
-                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDoctor2('" & dRow("DOC_NAME").ToString.Replace("'", "\'").ToUpper & "','" & dRow("DO_CODE") & "','" & dRow("docregfee") & "','" & dRow("dpc_desc") & "','" & dRow("DP_CODE") & "','" & dRow("DPC_PTNOSTARTCHAR") & "');" & Chr(34) & ">" & Regex.Replace(dRow("DOC_NAME").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" & System.Web.HttpUtility.HtmlEncode(sWord) & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDoctor2('" & JsArg(dRow("DOC_NAME").ToString.ToUpper) & "','" & JsArg(dRow("DO_CODE")) & "','" & JsArg(dRow("docregfee")) & "','" & JsArg(dRow("dpc_desc")) & "','" & JsArg(dRow("DP_CODE")) & "','" & JsArg(dRow("DPC_PTNOSTARTCHAR")) & "');" & Chr(34) & ">" & HighlightMatch(dRow("DOC_NAME").ToString, sWord) & "</a></li>")
                 Else
-                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDoctor('" & dRow("DOC_NAME").ToString.Replace("'", "\'").ToUpper & "','" & dRow("DO_CODE") & "','" & dRow("docregfee") & "','" & dRow("dpc_desc") & "','" & dRow("DP_CODE") & "','" & dRow("DPC_PTNOSTARTCHAR") & "');" & Chr(34) & ">" & Regex.Replace(dRow("DOC_NAME").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" & System.Web.HttpUtility.HtmlEncode(sWord) & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDoctor('" & JsArg(dRow("DOC_NAME").ToString.ToUpper) & "','" & JsArg(dRow("DO_CODE")) & "','" & JsArg(dRow("docregfee")) & "','" & JsArg(dRow("dpc_desc")) & "','" & JsArg(dRow("DP_CODE")) & "','" & JsArg(dRow("DPC_PTNOSTARTCHAR")) & "');" & Chr(34) & ">" & HighlightMatch(dRow("DOC_NAME").ToString, sWord) & "</a></li>")
                 End If
 
             Next
@@ -156,7 +156,7 @@ Partial Public Class PFAjaxRequest
             End If
             For Each dRow As DataRow In dtDrg.Rows
 
-                strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertRoom('" & dRow("CRC_DESC").ToString & "','" & dRow("crc_code") & "');" & Chr(34) & ">" & Regex.Replace(dRow("CRC_DESC").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" & System.Web.HttpUtility.HtmlEncode(sWord) & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                strTempDrg.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertRoom('" & JsArg(dRow("CRC_DESC")) & "','" & JsArg(dRow("crc_code")) & "');" & Chr(34) & ">" & HighlightMatch(dRow("CRC_DESC").ToString, sWord) & "</a></li>")
             Next
             If dtDrg.Rows.Count > 0 Then
                 strTempDrg.AppendLine("</Ul>")
@@ -244,8 +244,8 @@ Partial Public Class PFAjaxRequest
             strbuilder.AppendLine("    <table id='tblvisitbill'>")
             strbuilder.AppendLine("     <tbody >")
             strbuilder.AppendLine(" <tr>")
-            strbuilder.AppendLine("<td> Patient ID : " & dtBilldetails.Rows(0)("PT_NO").ToString & "</td>")
-            strbuilder.AppendLine("<td> Patient Name : " & dtBilldetails.Rows(0)("pt_ptname").ToString)
+            strbuilder.AppendLine("<td> Patient ID : " & HtmlText(dtBilldetails.Rows(0)("PT_NO")) & "</td>")
+            strbuilder.AppendLine("<td> Patient Name : " & HtmlText(dtBilldetails.Rows(0)("pt_ptname")))
             strbuilder.AppendLine("</td>")
             strbuilder.AppendLine("<td></td>")
             strbuilder.AppendLine("<td></td>")

@@ -188,7 +188,7 @@ Partial Public Class PFAjaxRequest
                     ' With no rows, a single message row keeps the table body from being empty.
                     If count = 0 Then
                         strBuild.AppendLine("<tr>")
-                        strBuild.AppendLine("<td colspan='12' style='text-align:center'>No In Patients !</td>")
+                        strBuild.AppendLine("<td colspan='16' style='text-align:center'>No In Patients !</td>")
                         strBuild.AppendLine("</tr>")
                     End If
 

@@ -336,9 +336,8 @@ Partial Public Class PFAjaxRequest
             End If
             Response.Write(strSB.ToString)
         Catch ex As Exception
-            ' The exception message goes back to the browser as the response body in place of the
-            ' list.
-            Response.Write(ex.Message)
+            Dim objGenFunc As New GenFunction
+            objGenFunc.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Sub

@@ -65,7 +65,7 @@ Partial Public Class PFAjaxRequest
             Dim wordPattern As String = Text.RegularExpressions.Regex.Escape(encodedWord)
             Dim highlight As String = "<span style='color:red'>" & encodedWord & "</span>"
             For Each dr As DataRow In dtinvitem.Rows
-                strList.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertPolicyName('" & dr("PO_CODE") & "','" & dr("POC_NAME") & "','" & dr("PO_COPAYFORALL") & "');" & Chr(34) & ">" & Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("POC_NAME").ToString()), wordPattern, Function(m As Text.RegularExpressions.Match) highlight, Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                strList.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertPolicyName('" & JsArg(dr("PO_CODE")) & "','" & JsArg(dr("POC_NAME")) & "','" & JsArg(dr("PO_COPAYFORALL")) & "');" & Chr(34) & ">" & Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("POC_NAME").ToString()), wordPattern, Function(m As Text.RegularExpressions.Match) highlight, Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
             Next
             If dtinvitem.Rows.Count > 0 Then
                 strList.AppendLine("</Ul>")
@@ -105,14 +105,14 @@ Partial Public Class PFAjaxRequest
                     dtpat = objconsult.Pat_details(c("PT_NO"))
                     dtdoc = objconsult.doc_details(c("DO_CODE"))
                     strList.AppendLine("<tr>")
-                    strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;' title='" & c("SAC_ALIAS") + " " + c("PATIENTNAME") & "'>")
-                    strList.AppendLine(c("SAC_ALIAS") + " " + c("PATIENTNAME") + "</td>")
+                    strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;' title='" & HtmlText(c("SAC_ALIAS") & " " & c("PATIENTNAME")) & "'>")
+                    strList.AppendLine(HtmlText(c("SAC_ALIAS") & " " & c("PATIENTNAME")) + "</td>")
                     strList.AppendLine("<td >" + c("PTN_YEARAGE").ToString() + "</td>")
                     strList.AppendLine("<td >" + gender + "</td>")
                     strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;'>" + dtpat.Rows(0)("PTC_LOADD1").ToString() + IIf(dtpat.Rows(0)("PTC_LOADD2").ToString() <> "", ",", "") + dtpat.Rows(0)("PTC_LOADD2").ToString() + IIf(dtpat.Rows(0)("PTC_LOADD3").ToString() <> "", ",", "") + dtpat.Rows(0)("PTC_LOADD3").ToString() + "</td>")
                     strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;'>" + "Dr." + c("DOC_NAME").ToString() + "</td>")
                     strList.AppendLine("<td><input id='patconsbtn' type='button' value='Select' class='NewButton' style='float:  left; margin:1px;'/>")
-                    strList.AppendLine("<input type='hidden' runat='server' value='" + c("VSC_SLNO") + "' id='VSC_SLNOhidden'/>")
+                    strList.AppendLine("<input type='hidden' runat='server' value='" + HtmlText(c("VSC_SLNO")) + "' id='VSC_SLNOhidden'/>")
                     strList.AppendLine("<input type='hidden' runat='server' value='" + c("DO_CODE") + "' id='DO_CODEhidden'/>")
                     strList.AppendLine("<input type='hidden' runat='server' value='" + c("PT_NO") + "' id='PT_NOhidden'/></td>")
                     strList.AppendLine("</tr>")
@@ -138,14 +138,14 @@ Partial Public Class PFAjaxRequest
                         gender = "Other"
                     End If
                     strList.AppendLine("<tr>")
-                    strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;' title='" & c("SAC_ALIAS") + " " + c("PATIENTNAME") & "'>")
-                    strList.AppendLine(c("SAC_ALIAS") + " " + c("PATIENTNAME") + "</td>")
+                    strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;' title='" & HtmlText(c("SAC_ALIAS") & " " & c("PATIENTNAME")) & "'>")
+                    strList.AppendLine(HtmlText(c("SAC_ALIAS") & " " & c("PATIENTNAME")) + "</td>")
                     strList.AppendLine("<td >" + c("PTN_YEARAGE").ToString() + "</td>")
                     strList.AppendLine("<td >" + gender + "</td>")
                     strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;'>" + dtpat.Rows(0)("PTC_LOADD1").ToString() + IIf(dtpat.Rows(0)("PTC_LOADD2").ToString() <> "", ",", "") + dtpat.Rows(0)("PTC_LOADD2").ToString() + IIf(dtpat.Rows(0)("PTC_LOADD3").ToString() <> "", ",", "") + dtpat.Rows(0)("PTC_LOADD3").ToString() + "</td>")
                     strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;'>" + "Dr." + c("DOC_NAME").ToString() + "</td>")
                     strList.AppendLine("<td><input  id='consultedbtn2' type='button' value='Select' class='NewButton' style='float:  left; margin:1px; '/>")
-                    strList.AppendLine("<input type='hidden' runat='server' value='" + c("VSC_SLNO") + "' id='VSC_SLNOhidden'/>")
+                    strList.AppendLine("<input type='hidden' runat='server' value='" + HtmlText(c("VSC_SLNO")) + "' id='VSC_SLNOhidden'/>")
                     strList.AppendLine("<input type='hidden' runat='server' value='" + c("DO_CODE") + "' id='DO_CODEhidden'/>")
                     strList.AppendLine("<input type='hidden' runat='server' value='" + c("PT_NO") + "' id='PT_NOhidden'/></td>")
                     strList.AppendLine("</tr>")
@@ -172,7 +172,7 @@ Partial Public Class PFAjaxRequest
             Dim wordPattern As String = Text.RegularExpressions.Regex.Escape(encodedWord)
             Dim highlight As String = "<span style='color:red'>" & encodedWord & "</span>"
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertFNationality('" & dr("NC_CODE") & "','" & dr("NCC_NATION") & "');" & Chr(34) & ">" & Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("NCC_NATION").ToString()), wordPattern, Function(m As Text.RegularExpressions.Match) highlight, Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertFNationality('" & JsArg(dr("NC_CODE")) & "','" & JsArg(dr("NCC_NATION")) & "');" & Chr(34) & ">" & Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("NCC_NATION").ToString()), wordPattern, Function(m As Text.RegularExpressions.Match) highlight, Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")

@@ -34,7 +34,7 @@ Partial Public Class PFAjaxRequest
                 sbDist.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtDist.Rows
-                sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrDistEmirates('" & dr("Dt_Code") & "','" & dr("Dt_Desc") & "','" & dr("St_Code") & "','" & dr("St_Desc") & "','" & dr("NC_CODE") & "','" & dr("NCC_NATION") & "');"">" & HighlightMatch(dr("Dt_Desc").ToString(), sWord) & "</a></li>")
+                sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrDistEmirates('" & JsArg(dr("Dt_Code")) & "','" & JsArg(dr("Dt_Desc")) & "','" & JsArg(dr("St_Code")) & "','" & JsArg(dr("St_Desc")) & "','" & JsArg(dr("NC_CODE")) & "','" & JsArg(dr("NCC_NATION")) & "');"">" & HighlightMatch(dr("Dt_Desc").ToString(), sWord) & "</a></li>")
             Next
             If dtDist.Rows.Count > 0 Then
                 sbDist.AppendLine("</Ul>")
@@ -61,7 +61,7 @@ Partial Public Class PFAjaxRequest
                 sbCity.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtCity.Rows
-                sbCity.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrCity('" & dr("Rg_Code") & "','" & dr("Rgc_Desc") & "','" & dr("Rgc_Pin") & "','" & dr("Tk_Code") & "','" & dr("Tkc_Desc") & "','" & dr("Dt_Code") & "','" & dr("Dt_Desc") & "','" & dr("St_Code") & "','" & dr("St_Desc") & "');"">" & HighlightMatch(dr("Rgc_Desc").ToString(), sWord) & "</a></li>")
+                sbCity.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrCity('" & JsArg(dr("Rg_Code")) & "','" & JsArg(dr("Rgc_Desc")) & "','" & JsArg(dr("Rgc_Pin")) & "','" & JsArg(dr("Tk_Code")) & "','" & JsArg(dr("Tkc_Desc")) & "','" & JsArg(dr("Dt_Code")) & "','" & JsArg(dr("Dt_Desc")) & "','" & JsArg(dr("St_Code")) & "','" & JsArg(dr("St_Desc")) & "');"">" & HighlightMatch(dr("Rgc_Desc").ToString(), sWord) & "</a></li>")
             Next
             If dtCity.Rows.Count > 0 Then
                 sbCity.AppendLine("</Ul>")
@@ -88,7 +88,7 @@ Partial Public Class PFAjaxRequest
                 sbState.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtState.Rows
-                sbState.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrState('" & dr("ST_DESC") & "','" & dr("ST_CODE") & "');"">" & HighlightMatch(dr("ST_DESC").ToString(), sWord) & "</a></li>")
+                sbState.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrState('" & JsArg(dr("ST_DESC")) & "','" & JsArg(dr("ST_CODE")) & "');"">" & HighlightMatch(dr("ST_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dtState.Rows.Count > 0 Then
                 sbState.AppendLine("</Ul>")
@@ -125,7 +125,7 @@ Partial Public Class PFAjaxRequest
                 pageHTML += " <table style='width: 100%;padding: 0px;margin-top:0px' class='CommonTable'>"
                 pageHTML += " <tr><th style='width:1px'>Notes:-</th></tr>"
 
-                pageHTML += "<tr><td style='white-space:normal;'><span >" & dtNotes.Rows(0)("PTC_REMARKS") & "</span></td></tr>"
+                pageHTML += "<tr><td style='white-space:normal;'><span >" & HtmlText(dtNotes.Rows(0)("PTC_REMARKS")) & "</span></td></tr>"
                 pageHTML += "</table></div>"
                 pageHTML += "</div>"
             End If
@@ -151,7 +151,7 @@ Partial Public Class PFAjaxRequest
                 sbMlc.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtMlc.Rows
-                sbMlc.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMlcType('" & dr("MLC_DESC") & "','" & dr("ML_CODE") & "');"">" & HighlightMatch(dr("MLC_DESC").ToString(), sWord) & "</a></li>")
+                sbMlc.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMlcType('" & JsArg(dr("MLC_DESC")) & "','" & JsArg(dr("ML_CODE")) & "');"">" & HighlightMatch(dr("MLC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dtMlc.Rows.Count > 0 Then
                 sbMlc.AppendLine("</Ul>")
@@ -176,7 +176,7 @@ Partial Public Class PFAjaxRequest
             If dtRel.Rows.Count > 0 Then
                 sbRel.AppendLine("<Ul>")
                 For Each dr As DataRow In dtRel.Rows
-                    sbRel.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRelation('" & dr("Rec_Desc") & "','" & dr("Re_Code") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(ctrl)) & "');"">" & HighlightMatch(dr("Rec_Desc").ToString(), sWord) & "</a></li>")
+                    sbRel.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRelation('" & JsArg(dr("Rec_Desc")) & "','" & JsArg(dr("Re_Code")) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(ctrl)) & "');"">" & HighlightMatch(dr("Rec_Desc").ToString(), sWord) & "</a></li>")
                 Next
                 sbRel.AppendLine("</Ul>")
             Else
@@ -214,9 +214,9 @@ Partial Public Class PFAjaxRequest
 
             For Each dr As DataRow In dtDist.Rows
                 If colname = "R" Then
-                    sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegion('" & dr("Rg_Code") & "','" & dr("Rgc_Desc") & "','" & dr("Rgc_Pin") & "','" & dr("Tk_Code") & "','" & dr("Tkc_Desc") & "','" & dr("Dt_Code") & "','" & dr("Dt_Desc") & "','" & dr("St_Code") & "','" & dr("St_Desc") & "','R');"">" & HighlightMatch(dr("Rgc_Desc").ToString(), sWord) & "</a></li>")
+                    sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegion('" & JsArg(dr("Rg_Code")) & "','" & JsArg(dr("Rgc_Desc")) & "','" & JsArg(dr("Rgc_Pin")) & "','" & JsArg(dr("Tk_Code")) & "','" & JsArg(dr("Tkc_Desc")) & "','" & JsArg(dr("Dt_Code")) & "','" & JsArg(dr("Dt_Desc")) & "','" & JsArg(dr("St_Code")) & "','" & JsArg(dr("St_Desc")) & "','R');"">" & HighlightMatch(dr("Rgc_Desc").ToString(), sWord) & "</a></li>")
                 ElseIf colname = "P" Then
-                    sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegion('" & dr("Rg_Code") & "','" & dr("Rgc_Desc") & "','" & dr("Rgc_Pin") & "','" & dr("Tk_Code") & "','" & dr("Tkc_Desc") & "','" & dr("Dt_Code") & "','" & dr("Dt_Desc") & "','" & dr("St_Code") & "','" & dr("St_Desc") & "','P');"">" & HighlightMatch(dr("Rgc_Pin").ToString(), sWord) & "</a></li>")
+                    sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegion('" & JsArg(dr("Rg_Code")) & "','" & JsArg(dr("Rgc_Desc")) & "','" & JsArg(dr("Rgc_Pin")) & "','" & JsArg(dr("Tk_Code")) & "','" & JsArg(dr("Tkc_Desc")) & "','" & JsArg(dr("Dt_Code")) & "','" & JsArg(dr("Dt_Desc")) & "','" & JsArg(dr("St_Code")) & "','" & JsArg(dr("St_Desc")) & "','P');"">" & HighlightMatch(dr("Rgc_Pin").ToString(), sWord) & "</a></li>")
                 End If
             Next
             If dtDist.Rows.Count > 0 Then
@@ -244,7 +244,7 @@ Partial Public Class PFAjaxRequest
                 sbDist.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtDist.Rows
-                sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDistrict('" & dr("Dt_Code") & "','" & dr("Dt_Desc") & "','" & dr("St_Code") & "','" & dr("St_Desc") & "','" & dr("NC_CODE") & "','" & dr("NCC_NATION") & "');"">" & HighlightMatch(dr("Dt_Desc").ToString(), sWord) & "</a></li>")
+                sbDist.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDistrict('" & JsArg(dr("Dt_Code")) & "','" & JsArg(dr("Dt_Desc")) & "','" & JsArg(dr("St_Code")) & "','" & JsArg(dr("St_Desc")) & "','" & JsArg(dr("NC_CODE")) & "','" & JsArg(dr("NCC_NATION")) & "');"">" & HighlightMatch(dr("Dt_Desc").ToString(), sWord) & "</a></li>")
             Next
             If dtDist.Rows.Count > 0 Then
                 sbDist.AppendLine("</Ul>")

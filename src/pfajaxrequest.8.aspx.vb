@@ -216,6 +216,7 @@ Partial Class PFAjaxRequest
             End If
             sbimp.AppendLine("        </tbody></table>")
             sbimp.AppendLine("    </div>")
+            sbimp.AppendLine("</div>")
             Response.Write(sbimp.ToString())
         Catch ex As Exception
             Dim objLog As New GenFunction

@@ -100,8 +100,7 @@ Partial Public Class PFAjaxRequest
                             sbAdvDetailHistory.AppendLine("<td>" & objGenFun.GetDateString(dtrow("BILLDATE"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
                             sbAdvDetailHistory.AppendLine("<td style='text-align:right;padding-right:10px;'>" & FormatNumber(dtrow("OAC_AMOUNT"), Convert.ToInt32(decimalCount), , , TriState.False) & "</td>")
                             sbAdvDetailHistory.AppendLine("</tr>")
-                            ' This sums the raw bill amounts, and the refund is deducted from the
-                            ' sum afterwards.
+                            ' Settled is the sum of the bill amounts.
                             decSettledAmt += CDec(dtrow("OAC_AMOUNT"))
                         End If
                     Else
@@ -129,10 +128,8 @@ Partial Public Class PFAjaxRequest
 
             sbAdvDetailHistory.AppendLine("</div> ")
 
-            ' Worked example: advance 1000, refund 100, bills 300 + 200. Settled is 500 - 100 =
-            ' 400, and balance is 1000 - (400 + 100) = 500, which is the advance minus the raw
-            ' bill sum.
-            decSettledAmt = decSettledAmt - decRefundAmt
+            ' Worked example: advance 1000, refund 100, bills 300 + 200. Settled is 500, and
+            ' balance is 1000 - (500 + 100) = 400.
             decBalAmt = decAdvAmt - (decSettledAmt + decRefundAmt)
             sbAdvDetailHistory.AppendLine("<div class='LGBorder' style='width:100%;background: whitesmoke;box-sizing:border-box;padding:3px;color:black;' id='divBottomAdvHistory'>")
             sbAdvDetailHistory.AppendLine("<table style='width:100%;'>")

@@ -51,6 +51,13 @@ Public Class BillingLookupsTests
     End Sub
 
     <Fact>
+    Public Sub CallDoctorEncodesTheNameAndReadsTheWordAsText()
+        Dim body As String = Site.SignedIn().Page("OP_callDoctor", "MhCode", "H5", "searchval", "o'neil (a", "id", "txtDoc")
+        Assert.Contains("InsertTextDoctor('DR O\u0027NEIL (A", body)
+        Assert.Contains("DR <span style='color:red'>o&#39;neil (a</span>&amp;B)</a></li>", body)
+    End Sub
+
+    <Fact>
     Public Sub DirectDoctorListsAtMostFifty()
         Dim site As Site = Site.SignedIn()
         Assert.Equal(50, Site.Items(site.Page("OP_DirectDoctor", "searchval", "i5cap", "type", ""), "numbat").Split("|"c).Length)

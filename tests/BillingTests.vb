@@ -22,6 +22,7 @@ Public Class BillingTests
     <InlineData("billno|I4B02", "I4B02")>
     <InlineData("Ptno| i4p003 ", "I4B03")>
     <InlineData("Ptname|bruno", "I4B02")>
+    <InlineData("Ptno|0|Ptname|bruno", "I4B02")>
     <InlineData("Type|>=|Net|600", "I4B02 I4B06")>
     <InlineData("Customer|I4C1", "I4B02")>
     <InlineData("BillSerial|I4X", "I4B03")>
@@ -37,6 +38,7 @@ Public Class BillingTests
     Public Sub OpSearchCompactModeShowsCancelledAndNoBills()
         Assert.Contains("<div class='Cancelled RowLegend'>Cancelled</div>", Search("billno", "I4B06"))
         Assert.Contains("No Bills !", Search("billno", "I4NONE"))
+        Assert.Matches("I4B07 <input[^>]*/>\s*</td>\s*<td> Inpatient Credit </td>", Search("Date", "10/02/2025", "TDate", "10/02/2025"))
     End Sub
 
     <Fact>
@@ -105,6 +107,7 @@ Public Class BillingTests
         Assert.Contains("I4RP01", body)
         Assert.Contains("I4RP02", body)
         Assert.Matches("Grand Total :</td>\s*<td>400.00</td>", body)
+        Assert.Contains("Patient Name : DAN O&#39;ZORBEL", Site.SignedIn().Page("OP_GetBillDetails", "ptno", "I4P004", "vscslno", "I4V9"))
     End Sub
 
     <Fact>
@@ -114,7 +117,7 @@ Public Class BillingTests
         Assert.Contains("<td>I4B01</td>", body)
         Assert.Contains("<td>I4RP01</td>", body)
         Assert.Matches("Advance Amount : </td>\s*<td style='font-weight:bold;'>1,000.00</td>\s*<td>Refund Amount : </td>\s*<td style='font-weight:bold;'>100.00</td>\s*" &
-                       "<td>Settled Amount : </td>\s*<td style='font-weight:bold;'>400.00</td>\s*<td>Balance Amount : </td>\s*<td style='font-weight:bold;'>500.00</td>", body)
+                       "<td>Settled Amount : </td>\s*<td style='font-weight:bold;'>500.00</td>\s*<td>Balance Amount : </td>\s*<td style='font-weight:bold;'>400.00</td>", body)
     End Sub
 
     <Fact>

@@ -20,6 +20,7 @@ Public Class EmrTests
         Assert.Contains("src='../Img/nophoto.png'", body)
         Assert.Contains("<div id='lblPatDOB'>Male</div>", body)
         Assert.Contains("<div id='lblPatAge'>9 Days</div>", body)
+        Assert.Contains(">. Quillbank O&#39;babu </div>", body)
         Assert.Contains("<div id='divPatientToolBar' style='margin-top:40px;vertical-align:bottom'>", body)
         Assert.Equal("", browser.Page("EMR_LoadPatientInfo", "sPatientNo", "I9NOSUCH"))
     End Sub
@@ -38,6 +39,7 @@ Public Class EmrTests
         Assert.DoesNotContain("MEERA", body)
         Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(browser.Page("EMR_EmployeeList", "sWord", "quillbank"), "<li>").Count)
         Assert.Equal("", browser.Page("EMR_EmployeeList", "sWord", "I9NOSUCH"))
+        Assert.Contains("InsertDoctor('TOM \&quot;TJ\&quot; O\u0027NEIL','I9E3');", browser.Page("EMR_EmployeeList", "sWord", "tom"))
     End Sub
 
     <Fact>

@@ -102,6 +102,7 @@ Public Class FeedbackTests
         Dim body As String = Site.SignedIn("I8RIGHTS").Page("FB_GetActionPendingList", "FromDate", Day, "Type", "I", "Group", "I8G1")
         Assert.Contains("data-fbslno='I8F2'", body)
         Assert.DoesNotContain("data-fbslno='I8F3'", body)
+        Assert.Contains("Mr. QUOKKA O&#39;DISCHARGED</td>", body)
     End Sub
 
     <Fact>
@@ -109,5 +110,6 @@ Public Class FeedbackTests
         Dim body As String = Site.SignedIn("I8RIGHTS").Page("FB_GetOptionList", "sWord", "kind")
         Assert.Contains("QUOKKA <span style='color:red'>kind</span> NURSES", body)
         Assert.DoesNotContain("CLEAN", body)
+        Assert.Contains("SelectOption('QUOKKA KIND, SAID \&quot;WELCOME\&quot;','I8O3');", body)
     End Sub
 End Class

@@ -45,12 +45,13 @@ Public Class FrontDeskTests
         Assert.Contains("Zephyr Gamma", consulted)
         Assert.Contains("Zephyr Epsilon", consulted)
         Assert.DoesNotContain("Zephyr Alpha", consulted)
-        Assert.Equal(1, Count(body, "Pending Outpatients"))
-        Assert.Equal(3, Count(body, "Consulted Outpatients"))
+        ' V (I3V7) shows as Consulted, and is counted so.
+        Assert.Equal(2, Count(body, "Pending Outpatients"))
+        Assert.Equal(4, Count(body, "Consulted Outpatients"))
         Assert.Equal(1, Count(body, "Being Seen"))
         Assert.Equal(2, Count(body, "Completed Outpatients"))
         Assert.Equal(1, Count(body, "New Patients"))
-        Assert.Equal(5, Count(body, "Total Outpatients"))
+        Assert.Equal(7, Count(body, "Total Outpatients"))
     End Sub
 
     <Fact>
@@ -71,6 +72,13 @@ Public Class FrontDeskTests
         Assert.Equal(4, Count(body, "Visited Patients"))
         Assert.Equal(1, Count(body, "New Patients"))
         Assert.Equal(4, Count(body, "Total Appointments"))
+    End Sub
+
+    <Fact>
+    Public Sub AppScreenOffersCancelForAPastBookingOfARegisteredPatient()
+        Dim s As Site = Site.SignedIn("I3CANCEL")
+        s.Page("OP_SetMHCode", "MH_Code", "H3", "CounterCode", "I3C1", "countername", "Zephyr Counter One")
+        Assert.Contains("id='btnCancel'  value='Cancel Visit' data-apbkslno='3005'", s.Page("GetOPList", "docode", "I3D1", "Screen", "App", "Date", "31/01/2026"))
     End Sub
 
     <Fact>
@@ -100,13 +108,14 @@ Public Class FrontDeskTests
         Dim parts() As String = body.Split({"<div id='consultedDiv'"}, StringSplitOptions.None)
         Assert.Contains("Mr. ZEPHYR ALPHA</td>", parts(0))
         Assert.Contains("1 Zephyr Lane,Windham</td>", parts(0))
+        Assert.Contains("title='Mr. ZEPHYR O&#39;ZETA'>", parts(0))
         Assert.DoesNotContain("ZEPHYR GAMMA", parts(0))
         Assert.Contains("3 Zephyr Lane,Eastby</td>", parts(1))
         Assert.DoesNotContain("ZEPHYR BETA", body)
     End Sub
 
     <Theory>
-    <InlineData("3001", "Patient ID: I3P1", "Zephyr note: bring old reports")>
+    <InlineData("3001", "Patient ID: I3P1", "Zephyr note: bring old reports &amp; BP &lt; 140")>
     <InlineData("3002", "Patient ID: New Patient", "<span ></span>")>
     Public Sub AppointmentNotesShowTheBookingsRemarks(ByVal slno As String, ByVal patient As String, ByVal notes As String)
         Dim body As String = Site.SignedIn().Page("GetPatient-Appoint-Notes", "PtNo", slno)

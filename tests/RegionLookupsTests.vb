@@ -52,6 +52,21 @@ Public Class RegionLookupsTests
         End If
     End Sub
 
+    <Theory>
+    <InlineData("GetDistrict")>
+    <InlineData("OP_GetPrDistrict")>
+    <InlineData("OP_GetPrCity")>
+    <InlineData("Reg_GetRegionDetails")>
+    <InlineData("OP_GetPrState")>
+    <InlineData("OP_NationalityList")>
+    <InlineData("GetMlctype")>
+    <InlineData("GetRelations")>
+    Public Sub LookupPassesNamesWithAnApostropheToTheScriptEncoded(ByVal reqType As String)
+        Dim body As String = Site.SignedIn().Page(reqType, "sWord", "o'neil", "Ctrl", "txtRegion")
+        Assert.Contains("O\u0027NEIL", body)
+        Assert.DoesNotContain("O'NEIL", body)
+    End Sub
+
     <Fact>
     Public Sub RegionSearchMatchesNamesForTxtRegionAndPinCodesForTxtPin()
         Dim site As Site = Site.SignedIn()

@@ -21,10 +21,15 @@ Public Class RegistrationLookupsTests
         Assert.Equal(expected, Site.Items(Site.SignedIn().Lookup(reqType, query, "quoll"), "quoll"))
         Dim none As String = Site.SignedIn().Lookup(reqType, query, "zzqq")
         If empty = "NoData" Then
-            Assert.Matches("^<Ul>\s*<li><a><span +id='spnError' style='color:red'>No Data Found</span></a><li>\s*</Ul>\s*$", none)
+            Assert.Matches("^<Ul>\s*<li><a><span +id='spnError' style='color:red'>No Data Found</span></a></li>\s*</Ul>\s*$", none)
         Else
             Assert.Equal("", none)
         End If
+        ' O'NEIL (A&B): the script gets the name encoded, and the bracket in the word is text.
+        Dim quoted As String = Site.SignedIn().Lookup(reqType, query, "o'neil (a")
+        Assert.Contains("O\u0027NEIL (A", quoted)
+        Assert.DoesNotContain("NEIL (A&B", quoted)
+        Assert.Contains("<span style='color:red'>o&#39;neil (a</span>&amp;B)", quoted)
     End Sub
 
     <Fact>
