@@ -25,7 +25,7 @@ Partial Class PFAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each Row As DataRow In Rsdata.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrDoctor('" & ScriptArgument(Row("DOC_NAME").ToString()) & "','" & ScriptArgument(Row("DO_CODE").ToString()) & "');"">" & HighlightMatch(Row("DOC_NAME").ToString(), seachval) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrDoctor('" & JsArg(Row("DOC_NAME").ToString()) & "','" & JsArg(Row("DO_CODE").ToString()) & "');"">" & HighlightMatch(Row("DOC_NAME").ToString(), seachval) & "</a></li>")
             Next
             If Rsdata.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -48,7 +48,7 @@ Partial Class PFAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each Row As DataRow In Rsdata.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrCusomer('" & ScriptArgument(Row("CUC_NAME").ToString()) & "','" & ScriptArgument(Row("CU_CODE").ToString()) & "');"">" & HighlightMatch(Row("CUC_NAME").ToString(), seachval) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrCusomer('" & JsArg(Row("CUC_NAME").ToString()) & "','" & JsArg(Row("CU_CODE").ToString()) & "');"">" & HighlightMatch(Row("CUC_NAME").ToString(), seachval) & "</a></li>")
             Next
             If Rsdata.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -59,11 +59,4 @@ Partial Class PFAjaxRequest
             objgen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-    ''' <summary>
-    ''' JavaScript escaping comes first because the browser removes the attribute encoding before
-    ''' running the onclick script.
-    ''' </summary>
-    Private Shared Function ScriptArgument(ByVal value As String) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value))
-    End Function
 End Class

@@ -204,7 +204,7 @@ Partial Class PFAjaxRequest
                 sthtml.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In objds.Rows
-                sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertTextDoctor(" & "'" + JsArg(dr("DOC_NAME")) & "'" & "," & "'" & JsArg(dr("DO_CODE")) & "'" & "," & "'" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(id)) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("DOC_NAME").ToString(), seachval) & "</a></li>")
+                sthtml.AppendLine("<li><a href='javascript:void(0)' onclick=" + Chr(34) & "javascript:InsertTextDoctor(" & "'" + JsArg(dr("DOC_NAME")) & "'" & "," & "'" & JsArg(dr("DO_CODE")) & "'" & "," & "'" & JsArg(id) & "'" & ");" + Chr(34) & ">" & HighlightMatch(dr("DOC_NAME").ToString(), seachval) & "</a></li>")
             Next
             If objds.Rows.Count > 0 Then
                 sthtml.AppendLine("</Ul>")

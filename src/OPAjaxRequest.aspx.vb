@@ -133,12 +133,12 @@ Partial Public Class PFAjaxRequest
                         Else
                             ' The photo file name is encoded, but the configured image path is
                             ' inserted as read from hospital settings.
-                            _objstr.AppendLine("<img src='" & _hspset.WebImagePath & "/PatientPhoto/" & EncodeCell(objrow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' data-ptno='" & objrow("PT_NO") & "' id='imgPatient'/>")
+                            _objstr.AppendLine("<img src='" & _hspset.WebImagePath & "/PatientPhoto/" & HtmlText(objrow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' data-ptno='" & objrow("PT_NO") & "' id='imgPatient'/>")
                         End If
                         ' Dots are stripped from the salutation before ". " is added, so an alias
                         ' stored with or without a trailing dot renders the same. The name is
                         ' converted to proper case before encoding.
-                        _objstr.AppendLine("<span style='font-weight:bold;' class='spnPatientName'>" & EncodeCell(objrow("sac_alias").ToString.Replace(".", "")) & ". " & EncodeCell(StrConv(objrow("PATIENTNAME"), VbStrConv.ProperCase)) & "</span></td>")
+                        _objstr.AppendLine("<span style='font-weight:bold;' class='spnPatientName'>" & HtmlText(objrow("sac_alias").ToString.Replace(".", "")) & ". " & HtmlText(StrConv(objrow("PATIENTNAME"), VbStrConv.ProperCase)) & "</span></td>")
                         Dim strAge As String = ""
                         ' The waiting list shows the year part when it is zero or more, but months
                         ' and days only when above zero. For 0 years, 3 months, 12 days this gives
@@ -153,7 +153,7 @@ Partial Public Class PFAjaxRequest
                         If Not IsDBNull(objrow("DAYAGE")) AndAlso objrow("DAYAGE") > 0 Then
                             strAge = strAge & "<span style='color:orangered;'>" & objrow("DAYAGE") & "</span>" & "D"
                         End If
-                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 80px;white-space:  nowrap;'>" & strAge & " / " & EncodeCell(objrow("PTC_SEX")) & "</td>")
+                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 80px;white-space:  nowrap;'>" & strAge & " / " & HtmlText(objrow("PTC_SEX")) & "</td>")
                         ' When the clinic setting returns "N", Type comes from VSC_FIRST, and both
                         ' "N" and "F" read as New. Otherwise it comes from VSC_ENT, where only "N"
                         ' reads as New. Any other non-null value shows Old, and null shows an
@@ -172,8 +172,8 @@ Partial Public Class PFAjaxRequest
                                 _objstr.AppendLine("<td></td>")
                             End If
                         End If
-                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'>" & EncodeCell(objrow("Nationality")) & "</td>")
-                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'> " & EncodeCell(objrow("DOC_NAME")) & "</td>")
+                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'>" & HtmlText(objrow("Nationality")) & "</td>")
+                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'> " & HtmlText(objrow("DOC_NAME")) & "</td>")
                         If _hspset.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                             _objstr.AppendLine("<td style='text-align:center;'>" & objrow("vsn_token") & "</td>")
                         End If
@@ -264,7 +264,7 @@ Partial Public Class PFAjaxRequest
                                 _objstr.AppendLine("<td></td>")
                         End Select
                         _objstr.AppendLine("<td style='width:1%;'></td>")
-                        _objstr.AppendLine("<td  title='" & EncodeCell(objrow("PTC_MOBILE")) & "'  style='overflow:  hidden; text-overflow: ellipsis;cursor:pointer;max-width: 30px;white-space:  nowrap;'>" & EncodeCell(objrow("PTC_MOBILE")) & "</td>")
+                        _objstr.AppendLine("<td  title='" & HtmlText(objrow("PTC_MOBILE")) & "'  style='overflow:  hidden; text-overflow: ellipsis;cursor:pointer;max-width: 30px;white-space:  nowrap;'>" & HtmlText(objrow("PTC_MOBILE")) & "</td>")
                         ' These data attributes sit on a hidden link icon for client script. Here
                         ' visitdate and visitstatus are omitted when null, while the consulted
                         ' table always writes data-visitdate, empty when null.
@@ -338,9 +338,9 @@ Partial Public Class PFAjaxRequest
                         If IsDBNull(objrow("PATIENTPHOTO")) Then
                             _objstr.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                         Else
-                            _objstr.AppendLine("<img src='" & _hspset.WebImagePath & "/PatientPhoto/" & EncodeCell(objrow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                            _objstr.AppendLine("<img src='" & _hspset.WebImagePath & "/PatientPhoto/" & HtmlText(objrow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
-                        _objstr.AppendLine("<span style='font-weight:bold;' class='spnPatientName'>" & EncodeCell(objrow("sac_alias").ToString.Replace(".", "")) & ". " & EncodeCell(StrConv(objrow("PATIENTNAME"), VbStrConv.ProperCase)) & "</span></td>")
+                        _objstr.AppendLine("<span style='font-weight:bold;' class='spnPatientName'>" & HtmlText(objrow("sac_alias").ToString.Replace(".", "")) & ". " & HtmlText(StrConv(objrow("PATIENTNAME"), VbStrConv.ProperCase)) & "</span></td>")
                         Dim strAge As String = ""
                         ' Years appear only when above zero here, unlike the waiting list, so
                         ' infants under one year show months and days only.
@@ -354,7 +354,7 @@ Partial Public Class PFAjaxRequest
                             strAge = strAge & "<span style='color:orangered;'>" & objrow("DAYAGE") & "</span>" & "D"
                         End If
 
-                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 80px;white-space:  nowrap;'>" & strAge & " / " & EncodeCell(objrow("PTC_SEX")) & "</td>")
+                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 80px;white-space:  nowrap;'>" & strAge & " / " & HtmlText(objrow("PTC_SEX")) & "</td>")
                         If strWtngModeArrived = "N" Then
                             If Not IsDBNull(objrow("VSC_FIRST")) Then
                                 _objstr.AppendLine("<td>" & IIf(objrow("VSC_FIRST") = "N", "New", IIf(objrow("VSC_FIRST") = "F", "New", "Old")) & "</td>")
@@ -369,8 +369,8 @@ Partial Public Class PFAjaxRequest
                                 _objstr.AppendLine("<td></td>")
                             End If
                         End If
-                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'>" & EncodeCell(objrow("Nationality")) & "</td>")
-                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'>" & EncodeCell(objrow("DOC_NAME")) & "</td>")
+                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'>" & HtmlText(objrow("Nationality")) & "</td>")
+                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 75px;white-space:  nowrap;'>" & HtmlText(objrow("DOC_NAME")) & "</td>")
                         If _hspset.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                             _objstr.AppendLine("<td style='text-align:center;'>" & objrow("vsn_token") & "</td>")
                         End If
@@ -451,7 +451,7 @@ Partial Public Class PFAjaxRequest
                                 _objstr.AppendLine("<td></td>")
                         End Select
                         _objstr.AppendLine("<td style='width:1%;'></td>")
-                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;cursor:pointer;max-width: 30px;white-space:  nowrap;'>" & EncodeCell(objrow("PTC_MOBILE")) & "</td>")
+                        _objstr.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;cursor:pointer;max-width: 30px;white-space:  nowrap;'>" & HtmlText(objrow("PTC_MOBILE")) & "</td>")
                         _tmpClass = "data-visitno='" & objrow("vsc_slno") & "' "
                         _tmpClass = _tmpClass & "data-ptno='" & objrow("PT_NO") & "' "
                         _tmpClass = _tmpClass & "data-docode='" & objrow("do_Code") & "' "
@@ -542,9 +542,9 @@ Partial Public Class PFAjaxRequest
                         If IsDBNull(objrow("PATIENTPHOTO")) Then
                             _objstr.AppendLine("<img src='../img/nophoto.png' class='PLink' data-ptno='" & objrow("ApBk_PtNo") & "' style='width:20px;height:auto;' id='imgPatient'/>")
                         Else
-                            _objstr.AppendLine("<img src='" & _hspset.WebImagePath & "/PatientPhoto/" & EncodeCell(objrow("PATIENTPHOTO")) & "' class='PLink' data-ptno='" & objrow("ApBk_PtNo") & "' style='width:20px;height:auto;vertical-align: bottom;' id='imgPatient'/>")
+                            _objstr.AppendLine("<img src='" & _hspset.WebImagePath & "/PatientPhoto/" & HtmlText(objrow("PATIENTPHOTO")) & "' class='PLink' data-ptno='" & objrow("ApBk_PtNo") & "' style='width:20px;height:auto;vertical-align: bottom;' id='imgPatient'/>")
                         End If
-                        _objstr.AppendLine("<span class='spnPatientName'>" & EncodeCell(objrow("ApBk_PtName")) & "</span></td>")
+                        _objstr.AppendLine("<span class='spnPatientName'>" & HtmlText(objrow("ApBk_PtName")) & "</span></td>")
                         strInfo = ""
                         strStatus = ""
                         Dim strAge As String = ""
@@ -561,15 +561,15 @@ Partial Public Class PFAjaxRequest
                         ' The slash is added only when some age part exists and SEX is not null.
                         ' With no age parts the cell shows just the encoded sex, or nothing.
                         If strAge <> "" And Not IsDBNull(objrow("SEX")) Then strAge = strAge & "/"
-                        _objstr.AppendLine("<td>" & strAge & EncodeCell(objrow("SEX")) & "</td>")
+                        _objstr.AppendLine("<td>" & strAge & HtmlText(objrow("SEX")) & "</td>")
 
                         ' A null patient number is treated as empty, so only a non-empty number
                         ' shows Revisit.
                         _objstr.AppendLine("<td>" & IIf(IIf(IsDBNull(objrow("ApBK_PtNo")), "", objrow("ApBK_PtNo")) <> "", "Revisit", "New") & "</td>")
 
-                        _objstr.AppendLine("<td>" & EncodeCell(objrow("Nationality")) & "</td>")
+                        _objstr.AppendLine("<td>" & HtmlText(objrow("Nationality")) & "</td>")
 
-                        _objstr.AppendLine("<td style='text-overflow: ellipsis;max-width: 150px;'  title='" & EncodeCell(objrow("DOC_NAME")) & "'>" & EncodeCell(objrow("DOC_NAME")) & "</td>")
+                        _objstr.AppendLine("<td style='text-overflow: ellipsis;max-width: 150px;'  title='" & HtmlText(objrow("DOC_NAME")) & "'>" & HtmlText(objrow("DOC_NAME")) & "</td>")
 
                         If objrow("APBK_APPCONFIRM") = "Y" Then strInfo = "<img src='../Img/ConfirmGreen.png' title='Confirmed'>"
                         Dim strApbkslno As String = ""
@@ -588,9 +588,9 @@ Partial Public Class PFAjaxRequest
                             strStatus = "<div class='Reserved RowLegend'>Reserved</div>"
                         End If
                         _objstr.AppendLine("<td>" & strStatus & "</td>")
-                        _objstr.AppendLine("<td>" & EncodeCell(objrow("ApBk_PtMobile")) & "</td>")
+                        _objstr.AppendLine("<td>" & HtmlText(objrow("ApBk_PtMobile")) & "</td>")
                         If Not IsDBNull(objrow("ptc_lophone")) Then
-                            _objstr.AppendLine("<td>" & EncodeCell(objrow("ptc_lophone")) & "</td>")
+                            _objstr.AppendLine("<td>" & HtmlText(objrow("ptc_lophone")) & "</td>")
                         Else
                             _objstr.AppendLine("<td></td>")
                         End If
@@ -701,15 +701,15 @@ Partial Public Class PFAjaxRequest
                         ' only in the total.
                         If _dt_Rms.Rows(intCntr).Item("CRC_ENGAGED") = "N" Then
                             _objstr.AppendLine("<div id='DivRooms' class='Free'>")
-                            _objstr.AppendLine("<div class='RNCSS'>" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_ALIAS")) + "</div>")
-                            _objstr.AppendLine("<input id='roomcodehidden' type='hidden' runat='server' value='" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_CODE")) + "'/>")
-                            _objstr.AppendLine("<input id='roomdeschidden' type='hidden' runat='server' value='" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_DESC")) + "'/>")
+                            _objstr.AppendLine("<div class='RNCSS'>" + HtmlText(_dt_Rms.Rows(intCntr).Item("CRC_ALIAS")) + "</div>")
+                            _objstr.AppendLine("<input id='roomcodehidden' type='hidden' runat='server' value='" + HtmlText(_dt_Rms.Rows(intCntr).Item("CRC_CODE")) + "'/>")
+                            _objstr.AppendLine("<input id='roomdeschidden' type='hidden' runat='server' value='" + HtmlText(_dt_Rms.Rows(intCntr).Item("CRC_DESC")) + "'/>")
                             _objstr.AppendLine("Free</div>")
 
 
                         Else
                             _objstr.AppendLine("<div id='DivRooms' class='Engaged'>")
-                            _objstr.AppendLine("<div class='RNCSS'>" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_ALIAS")) + "</div>")
+                            _objstr.AppendLine("<div class='RNCSS'>" + HtmlText(_dt_Rms.Rows(intCntr).Item("CRC_ALIAS")) + "</div>")
                             ' An engaged room reads Rows(0) of the session, patient and doctor
                             ' tables below. If any of these lookups returns no rows, indexing
                             ' throws and the whole fragment is dropped, because nothing has been
@@ -721,11 +721,11 @@ Partial Public Class PFAjaxRequest
                             _dtpat = _objopconsult.Pat_details(_dt_session.Rows(0)("PT_NO").ToString())
                             _dtdr = _objopconsult.doc_details(_dt_session.Rows(0)("DO_CODE").ToString())
 
-                            _objstr.AppendLine("<span class='SpDr'>Dr. " + EncodeCell(_dtdr.Rows(0)("DOC_NAME").ToString()) + "</span><br/>")
-                            _objstr.AppendLine("<span class='SpPatient' title='" + EncodeCell(_dtpat.Rows(0)("SAC_DESC").ToString()) + "." + EncodeCell(_dtpat.Rows(0)("PTC_PTNAME").ToString()) + "'>" + EncodeCell(_dtpat.Rows(0)("SAC_DESC").ToString()) + "." + EncodeCell(_dtpat.Rows(0)("PTC_PTNAME").ToString()) + "</span>")
-                            _objstr.AppendLine("<input id='roomcodehidden' type='hidden' runat='server' value='" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_CODE")) + "'/>")
-                            _objstr.AppendLine("<input id='vschidden' type='hidden' runat='server' value='" + EncodeCell(_dt_session.Rows(0)("VSC_SLNO")) + "'/>")
-                            _objstr.AppendLine("<input id='roomdeschidden' type='hidden' runat='server' value='" + EncodeCell(_dt_Rms.Rows(intCntr).Item("CRC_DESC")) + "'/><br/>")
+                            _objstr.AppendLine("<span class='SpDr'>Dr. " + HtmlText(_dtdr.Rows(0)("DOC_NAME").ToString()) + "</span><br/>")
+                            _objstr.AppendLine("<span class='SpPatient' title='" + HtmlText(_dtpat.Rows(0)("SAC_DESC").ToString()) + "." + HtmlText(_dtpat.Rows(0)("PTC_PTNAME").ToString()) + "'>" + HtmlText(_dtpat.Rows(0)("SAC_DESC").ToString()) + "." + HtmlText(_dtpat.Rows(0)("PTC_PTNAME").ToString()) + "</span>")
+                            _objstr.AppendLine("<input id='roomcodehidden' type='hidden' runat='server' value='" + HtmlText(_dt_Rms.Rows(intCntr).Item("CRC_CODE")) + "'/>")
+                            _objstr.AppendLine("<input id='vschidden' type='hidden' runat='server' value='" + HtmlText(_dt_session.Rows(0)("VSC_SLNO")) + "'/>")
+                            _objstr.AppendLine("<input id='roomdeschidden' type='hidden' runat='server' value='" + HtmlText(_dt_Rms.Rows(intCntr).Item("CRC_DESC")) + "'/><br/>")
                             _objstr.AppendLine("<img id='releasebtn' title='Release Room' type='button' runat='server' src='../img/Refresh.png' />")
 
                             _objstr.AppendLine("</div>")
@@ -872,13 +872,5 @@ Partial Public Class PFAjaxRequest
         End Try
 
     End Sub
-
-    ''' <summary>
-    ''' Converts a cell to text and HTML-encodes it. Convert.ToString turns DBNull into an empty
-    ''' string, so null cells render blank instead of throwing.
-    ''' </summary>
-    Private Shared Function EncodeCell(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 
 End Class

@@ -9,27 +9,6 @@ Partial Public Class PFAjaxRequest
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
-    ''' <summary>
-    ''' Each piece of text between matches and each match is HTML-encoded separately, so only the
-    ''' span tags reach the page as markup. A match is shown in sWord's own casing, not the casing
-    ''' in the text, e.g. typing "nag" in "Nagpur" shows "nagpur" with "nag" in red.
-    ''' </summary>
-    Private Function HighlightWord(ByVal text As String, ByVal sWord As String) As String
-        ' With an empty sWord nothing is highlighted and the whole text is only encoded.
-        If String.IsNullOrEmpty(sWord) Then Return HttpUtility.HtmlEncode(text)
-        Dim Result As New System.Text.StringBuilder
-        Dim LastIndex As Integer = 0
-        ' Regex.Escape makes the typed text match literally, so "." or "(" typed by the user is
-        ' not read as a pattern.
-        For Each M As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(sWord), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            Result.Append(HttpUtility.HtmlEncode(text.Substring(LastIndex, M.Index - LastIndex)))
-            Result.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
-            LastIndex = M.Index + M.Length
-        Next
-        Result.Append(HttpUtility.HtmlEncode(text.Substring(LastIndex)))
-        Return Result.ToString()
-    End Function
-
     Private Sub OP_BillingList(ByVal mhcode As String, ByVal Fdate As String, ByVal Tdate As String)
         Dim DBO As New GenFunction
         Dim DT As New DataTable
@@ -246,8 +225,8 @@ Partial Public Class PFAjaxRequest
             If DT.Rows.Count > 0 Then SB.AppendLine("<Ul>")
             For Each DR In DT.Rows
                 ' Every value in onclick passes through JsArg, and the visible name passes through
-                ' HighlightWord, so row data is always encoded before it reaches the page.
-                SB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTPAName('" & JsArg(DR("TPACode")) & "','" & JsArg(DR("TPAName")) & "','" & JsArg(DR("SCHEME")) & "','" & JsArg(DR("TPASchemeCode")) & "');"">" & HighlightWord(DR("TPAName").ToString(), sWord) & "</a></li>")
+                ' HighlightMatch, so row data is always encoded before it reaches the page.
+                SB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTPAName('" & JsArg(DR("TPACode")) & "','" & JsArg(DR("TPAName")) & "','" & JsArg(DR("SCHEME")) & "','" & JsArg(DR("TPASchemeCode")) & "');"">" & HighlightMatch(DR("TPAName").ToString(), sWord) & "</a></li>")
             Next
             If DT.Rows.Count > 0 Then SB.AppendLine("</Ul>")
 
@@ -278,7 +257,7 @@ Partial Public Class PFAjaxRequest
             For Each DR In DT.Rows
                 ' DataRow lookup by name ignores case when the name is unique, so TKC_DESC and
                 ' Tkc_Desc read the same column.
-                SB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTaluk('" & JsArg(DR("Tk_Code")) & "','" & JsArg(DR("Tkc_Desc")) & "','" & JsArg(DR("Dt_Code")) & "','" & JsArg(DR("Dt_Desc")) & "','" & JsArg(DR("St_Code")) & "','" & JsArg(DR("St_Desc")) & "');"">" & HighlightWord(DR("TKC_DESC").ToString(), sWord) & "</a></li>")
+                SB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTaluk('" & JsArg(DR("Tk_Code")) & "','" & JsArg(DR("Tkc_Desc")) & "','" & JsArg(DR("Dt_Code")) & "','" & JsArg(DR("Dt_Desc")) & "','" & JsArg(DR("St_Code")) & "','" & JsArg(DR("St_Desc")) & "');"">" & HighlightMatch(DR("TKC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If DT.Rows.Count > 0 Then SB.AppendLine("</Ul>")
 
@@ -303,7 +282,7 @@ Partial Public Class PFAjaxRequest
             If DT.Rows.Count > 0 Then
                 SB.AppendLine("<Ul>")
                 For Each DR In DT.Rows
-                    SB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrTaluk('" & JsArg(DR("Tk_Code")) & "','" & JsArg(DR("Tkc_Desc")) & "','" & JsArg(DR("Dt_Code")) & "','" & JsArg(DR("Dt_Desc")) & "','" & JsArg(DR("St_Code")) & "','" & JsArg(DR("St_Desc")) & "');"">" & HighlightWord(DR("TKC_DESC").ToString(), sWord) & "</a></li>")
+                    SB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPrTaluk('" & JsArg(DR("Tk_Code")) & "','" & JsArg(DR("Tkc_Desc")) & "','" & JsArg(DR("Dt_Code")) & "','" & JsArg(DR("Dt_Desc")) & "','" & JsArg(DR("St_Code")) & "','" & JsArg(DR("St_Desc")) & "');"">" & HighlightMatch(DR("TKC_DESC").ToString(), sWord) & "</a></li>")
                 Next
                 SB.AppendLine("</Ul>")
             Else

@@ -322,11 +322,8 @@ Partial Public Class PFAjaxRequest
             If dtgetUser.Rows.Count > 0 Then
                 strSB.AppendLine("<Ul>")
                 For Each dw As DataRow In dtgetUser.Rows
-                    ' The name goes through JavaScriptStringEncode first and HtmlEncode second
-                    ' because it sits in a JS string inside an HTML attribute: the browser undoes
-                    ' the HTML entities, then the script parses the JS escapes. StrConv
-                    ' proper-cases the name, so "JOHN SMITH" shows as "John Smith".
-                    strSB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertUName('" & System.Web.HttpUtility.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(StrConv(dw("USC_NAME"), vbProperCase, 0))) & "','" & System.Web.HttpUtility.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(dw("US_CODE")))) & "');"">" & HighlightMatches(StrConv(dw("USC_NAME"), vbProperCase, 0).ToString(), sword) & "</a></li>")
+                    ' StrConv proper-cases the name, so "JOHN SMITH" shows as "John Smith".
+                    strSB.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertUName('" & JsArg(StrConv(dw("USC_NAME"), vbProperCase, 0)) & "','" & JsArg(dw("US_CODE")) & "');"">" & HighlightMatch(StrConv(dw("USC_NAME"), vbProperCase, 0), sword) & "</a></li>")
                 Next
                 strSB.AppendLine("</Ul>")
             Else
@@ -341,30 +338,6 @@ Partial Public Class PFAjaxRequest
         End Try
 
     End Sub
-
-    ''' <summary>
-    ''' Returns the text HTML-encoded with each match of word wrapped in a red span. An empty word
-    ''' matches at every position, which puts an empty span before each character and one at the
-    ''' end.
-    ''' </summary>
-    Private Function HighlightMatches(ByVal text As String, ByVal word As String) As String
-        Dim sb As New Text.StringBuilder
-        Dim last As Integer = 0
-        ' Regex.Escape makes the search word match literally, so characters like "." or "(" typed
-        ' by the user are not treated as patterns. Matching ignores case.
-        For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(word), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            ' This is the plain text between the previous match and this one, encoded on its own
-            ' so only the added span tags reach the page as markup.
-            sb.Append(System.Web.HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            ' The search word is written, not the matched text, so the shown casing follows the
-            ' search: text "John" with word "jo" gives "<span>jo</span>hn".
-            sb.Append("<span style='color:red'>").Append(System.Web.HttpUtility.HtmlEncode(word)).Append("</span>")
-            last = m.Index + m.Length
-        Next
-        ' This appends whatever follows the last match, or the whole text when nothing matched.
-        sb.Append(System.Web.HttpUtility.HtmlEncode(text.Substring(last)))
-        Return sb.ToString()
-    End Function
 
 
 End Class

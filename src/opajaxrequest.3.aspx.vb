@@ -61,11 +61,8 @@ Partial Public Class PFAjaxRequest
             If dtinvitem.Rows.Count > 0 Then
                 strList.AppendLine("<Ul>")
             End If
-            Dim encodedWord As String = HttpUtility.HtmlEncode(sWord)
-            Dim wordPattern As String = Text.RegularExpressions.Regex.Escape(encodedWord)
-            Dim highlight As String = "<span style='color:red'>" & encodedWord & "</span>"
             For Each dr As DataRow In dtinvitem.Rows
-                strList.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertPolicyName('" & JsArg(dr("PO_CODE")) & "','" & JsArg(dr("POC_NAME")) & "','" & JsArg(dr("PO_COPAYFORALL")) & "');" & Chr(34) & ">" & Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("POC_NAME").ToString()), wordPattern, Function(m As Text.RegularExpressions.Match) highlight, Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                strList.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertPolicyName('" & JsArg(dr("PO_CODE")) & "','" & JsArg(dr("POC_NAME")) & "','" & JsArg(dr("PO_COPAYFORALL")) & "');" & Chr(34) & ">" & HighlightMatch(dr("POC_NAME").ToString(), sWord) & "</a></li>")
             Next
             If dtinvitem.Rows.Count > 0 Then
                 strList.AppendLine("</Ul>")
@@ -168,11 +165,8 @@ Partial Public Class PFAjaxRequest
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")
             End If
-            Dim encodedWord As String = HttpUtility.HtmlEncode(sWord)
-            Dim wordPattern As String = Text.RegularExpressions.Regex.Escape(encodedWord)
-            Dim highlight As String = "<span style='color:red'>" & encodedWord & "</span>"
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertFNationality('" & JsArg(dr("NC_CODE")) & "','" & JsArg(dr("NCC_NATION")) & "');" & Chr(34) & ">" & Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("NCC_NATION").ToString()), wordPattern, Function(m As Text.RegularExpressions.Match) highlight, Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertFNationality('" & JsArg(dr("NC_CODE")) & "','" & JsArg(dr("NCC_NATION")) & "');" & Chr(34) & ">" & HighlightMatch(dr("NCC_NATION").ToString(), sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")

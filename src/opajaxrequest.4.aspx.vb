@@ -176,7 +176,7 @@ Partial Public Class PFAjaxRequest
             If dtRel.Rows.Count > 0 Then
                 sbRel.AppendLine("<Ul>")
                 For Each dr As DataRow In dtRel.Rows
-                    sbRel.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRelation('" & JsArg(dr("Rec_Desc")) & "','" & JsArg(dr("Re_Code")) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(ctrl)) & "');"">" & HighlightMatch(dr("Rec_Desc").ToString(), sWord) & "</a></li>")
+                    sbRel.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRelation('" & JsArg(dr("Rec_Desc")) & "','" & JsArg(dr("Re_Code")) & "','" & JsArg(ctrl) & "');"">" & HighlightMatch(dr("Rec_Desc").ToString(), sWord) & "</a></li>")
                 Next
                 sbRel.AppendLine("</Ul>")
             Else

@@ -28,7 +28,7 @@ Partial Class PFAjaxRequest
                 sbDis.AppendLine("<Ul>")
             End If
             For Each drDis As DataRow In dtDis.Rows
-                sbDis.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegion('" & JsArg(drDis("Rg_Code")) & "','" & JsArg(drDis("Rgc_Desc")) & "','" & JsArg(drDis("Rgc_Pin")) & "','" & JsArg(drDis("Tk_Code")) & "','" & JsArg(drDis("Tkc_Desc")) & "','" & JsArg(drDis("Dt_Code")) & "','" & JsArg(drDis("Dt_Desc")) & "','" & JsArg(drDis("St_Code")) & "','" & JsArg(drDis("St_Desc")) & "','" & JsArg(ctrl) & "');"">" & HighlightWord(drDis("Rgc_Desc").ToString(), sWord) & "</a></li>")
+                sbDis.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegion('" & JsArg(drDis("Rg_Code")) & "','" & JsArg(drDis("Rgc_Desc")) & "','" & JsArg(drDis("Rgc_Pin")) & "','" & JsArg(drDis("Tk_Code")) & "','" & JsArg(drDis("Tkc_Desc")) & "','" & JsArg(drDis("Dt_Code")) & "','" & JsArg(drDis("Dt_Desc")) & "','" & JsArg(drDis("St_Code")) & "','" & JsArg(drDis("St_Desc")) & "','" & JsArg(ctrl) & "');"">" & HighlightMatch(drDis("Rgc_Desc").ToString(), sWord) & "</a></li>")
             Next
             If dtDis.Rows.Count > 0 Then
                 sbDis.AppendLine("</Ul>")
@@ -52,7 +52,7 @@ Partial Class PFAjaxRequest
                 sbDis.AppendLine("<Ul>")
             End If
             For Each drDis As DataRow In dtDis.Rows
-                sbDis.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDistrict('" & JsArg(drDis("Dt_Code")) & "','" & JsArg(drDis("Dt_Desc")) & "','" & JsArg(drDis("St_Code")) & "','" & JsArg(drDis("St_Desc")) & "','" & JsArg(drDis("NC_CODE")) & "','" & JsArg(drDis("NCC_NATION")) & "','" & JsArg(ctrl) & "');"">" & HighlightWord(drDis("Dt_Desc").ToString(), sWord) & "</a></li>")
+                sbDis.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDistrict('" & JsArg(drDis("Dt_Code")) & "','" & JsArg(drDis("Dt_Desc")) & "','" & JsArg(drDis("St_Code")) & "','" & JsArg(drDis("St_Desc")) & "','" & JsArg(drDis("NC_CODE")) & "','" & JsArg(drDis("NCC_NATION")) & "','" & JsArg(ctrl) & "');"">" & HighlightMatch(drDis("Dt_Desc").ToString(), sWord) & "</a></li>")
             Next
             If dtDis.Rows.Count > 0 Then
                 sbDis.AppendLine("</Ul>")
@@ -77,7 +77,7 @@ Partial Class PFAjaxRequest
                 sboc.AppendLine("<Ul>")
             End If
             For Each droc As DataRow In dtoc.Rows
-                sboc.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertOccupation('" & JsArg(droc("Occ_Desc")) & "','" & JsArg(droc("Oc_Code")) & "','" & JsArg(ctrl) & "');"">" & HighlightWord(droc("Occ_Desc").ToString(), sWord) & "</a></li>")
+                sboc.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertOccupation('" & JsArg(droc("Occ_Desc")) & "','" & JsArg(droc("Oc_Code")) & "','" & JsArg(ctrl) & "');"">" & HighlightMatch(droc("Occ_Desc").ToString(), sWord) & "</a></li>")
             Next
             If dtoc.Rows.Count > 0 Then
                 sboc.AppendLine("</Ul>")
@@ -102,7 +102,7 @@ Partial Class PFAjaxRequest
                 sbbg.AppendLine("<Ul>")
             End If
             For Each drbg As DataRow In dtbg.Rows
-                sbbg.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertBloodGroup('" & JsArg(drbg("BGRPNAME")) & "','" & JsArg(drbg("BLOODGROUPCODE")) & "','" & JsArg(drbg("BGC_RHTYPE")) & "','" & JsArg(ctrl) & "');"">" & HighlightWord(drbg("BGRPNAME").ToString(), sWord) & "</a></li>")
+                sbbg.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertBloodGroup('" & JsArg(drbg("BGRPNAME")) & "','" & JsArg(drbg("BLOODGROUPCODE")) & "','" & JsArg(drbg("BGC_RHTYPE")) & "','" & JsArg(ctrl) & "');"">" & HighlightMatch(drbg("BGRPNAME").ToString(), sWord) & "</a></li>")
             Next
             If dtbg.Rows.Count > 0 Then
                 sbbg.AppendLine("</Ul>")
@@ -125,7 +125,7 @@ Partial Class PFAjaxRequest
                 sboc.AppendLine("<Ul>")
             End If
             For Each droc As DataRow In dtoc.Rows
-                sboc.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAgent('" & JsArg(droc("Agc_Name")) & "','" & JsArg(droc("Ag_Code")) & "');"">" & HighlightWord(droc("Agc_Name").ToString(), sWord) & "</a></li>")
+                sboc.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAgent('" & JsArg(droc("Agc_Name")) & "','" & JsArg(droc("Ag_Code")) & "');"">" & HighlightMatch(droc("Agc_Name").ToString(), sWord) & "</a></li>")
             Next
             If dtoc.Rows.Count > 0 Then
                 sboc.AppendLine("</Ul>")
@@ -260,7 +260,7 @@ Partial Class PFAjaxRequest
                 sbTax.AppendLine("</Ul>")
             End If
             For Each drTax As DataRow In dtTax.Rows
-                sbTax.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTax('" & JsArg(drTax("Tx_Code")) & "','" & JsArg(drTax("Txc_Desc")) & "','" & JsArg(drTax("Txn_Salper")) & "','" & JsArg(ctrlId) & "');"">" & HighlightWord(drTax("TXC_DESC").ToString(), sWord) & "</a></li>")
+                sbTax.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTax('" & JsArg(drTax("Tx_Code")) & "','" & JsArg(drTax("Txc_Desc")) & "','" & JsArg(drTax("Txn_Salper")) & "','" & JsArg(ctrlId) & "');"">" & HighlightMatch(drTax("TXC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dtTax.Rows.Count > 0 Then
                 sbTax.AppendLine("</Ul>")
