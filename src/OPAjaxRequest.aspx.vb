@@ -42,14 +42,10 @@ Partial Public Class PFAjaxRequest
                 End If
             End If
 
-            Dim _OPappbk As New AppointmentBLL
             Dim _patfu As New OPBillBLL
             Dim _dtapp As New DataTable
             Dim _dtOP As New DataTable
             Dim _objsettings As New SettingsBLL
-            Dim _objrefdoc As New ReferenceBLL
-            Dim _invdocdet As New InvestigationBLL
-            Dim _objdocBLL As New DoctorBLL
             Dim _objopconsult As New OpConsultBLL
             Dim _dt_Rms As New DataTable
             Dim _dt_session As New DataTable
@@ -225,7 +221,6 @@ Partial Public Class PFAjaxRequest
                             strInfo = strInfo & "<img src='../img/followup.png' title='Followup'/>"
                         End If
                         '****************************Infectious diseases
-                        Dim strInfecStatus As String = ""
                         ' "VL" adds the Vulnerable icon and "CN" adds the Contagious icon. Any
                         ' other value adds nothing. The patient number goes into data-infdisptno
                         ' for client-side lookup and is empty when PT_NO is null.
@@ -418,7 +413,6 @@ Partial Public Class PFAjaxRequest
                         End If
                         '****************************Infectious diseases
 
-                        Dim strInfecStatus As String = ""
                         If Not IsDBNull(objrow("InfectStatus")) Then
                             Dim infectPtno As String = ""
                             If Not IsDBNull(objrow("pt_no")) Then
@@ -740,7 +734,6 @@ Partial Public Class PFAjaxRequest
 
             ' Ttl_Patients is reused for every figure in the summary blocks below.
             Dim Ttl_Patients = 0
-            Dim SqlFilter As String = ""
 
 
             If Screen = "CR" Then

@@ -32,45 +32,22 @@ Partial Class PFAjaxRequest
         Dim dt As New DataTable
         Dim dtToDate As Date
         Dim dtFromDate As Date
-        Dim oBillDtlDto As BillDtlDto
-        Dim oBillDtlBLL As BillDtlBLL
-        Dim Today As Date = Date.Today()
         Dim html As StringBuilder = New StringBuilder()
-        Dim oOPBilltr As DataTable
-        Dim ItemTypeCls As String = ""
         Dim j As Integer = 0
         Dim StrWhere As String = ""
         Dim oSettingsBLL As New SettingsBLL
         Dim oHospsetting As New HospitalSettingsDto
         Dim oOPBll As New OPBillBLL
-        Dim ds As DataSet
         Dim oPatientBll As New PatientBLL
         Try
-            Dim dtme As DataTable
-            Dim dr1 As DataRow
 
-            Dim drOPlist() As DataRow
             Dim countdr As Integer
-            Dim billtypecount As Integer
-            Dim drOPlistCash() As DataRow
             dt = New DataTable
             Dim dr As DataRow
-            Dim k As Integer
-            Dim tr As String
-            Dim dtHeader As DataTable
-            Dim dtdtl As DataTable
 
-            Dim dtdtl1 As DataTable
-            Dim dr9 As DataRow
-            Dim dr8 As DataRow
-            Dim btnUpdate As String
             Dim dtblDue As DataTable
-            Dim Strbillserial As String
             Dim strDue As String
 
-            Dim opBilltype As Integer
-            Dim discount As Integer
-            Dim gross As Integer
             Dim i As Integer
             ' An empty FromDate leaves dtFromDate at the Date default, so the range starts from
             ' the earliest date. An unparseable FromDate falls back to today.

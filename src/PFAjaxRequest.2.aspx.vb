@@ -24,15 +24,10 @@ Partial Class PFAjaxRequest
         Dim objFeedBackBLL As New PatientFeedBackBLL
 
 
-        Dim objOutPatientBLL As New OutPatientBLL
-        Dim objAppointmentBLL As New AppointmentBLL
-        Dim objInPatientBLL As New InPatientBLL
 
         Dim dsInpatient As New DataTable
         Dim dsOutPatient As New DataTable
-        Dim dsFeedBack As New DataTable
         Dim strHTML As New StringBuilder
-        Dim objReferenceBLL As ReferenceBLL
         Dim objSettingsBLL As SettingsBLL
         Dim dtFrom As DateTime, dtTo As DateTime
         Dim RowCnt As Integer
@@ -41,9 +36,6 @@ Partial Class PFAjaxRequest
         RowCnt = 0
         objSettingsBLL = New SettingsBLL
         objHospitalSettingsDto = New HospitalSettingsDto
-        objReferenceBLL = New ReferenceBLL
-        Dim objInvestigationBLL As InvestigationBLL = New InvestigationBLL
-        Dim objDoctorBLL As DoctorBLL = New DoctorBLL
 
         Try
             ' FromDate is parsed twice with the same "dd/MM/yyyy" mask, so dtFrom and dtTo are
@@ -478,7 +470,6 @@ Partial Class PFAjaxRequest
             End Select
 
             Dim UnatFBCnt As Integer = 0, FBCnt As Integer
-            Dim strStatusLit As String = ""
             Dim dtFeedBack As New DataTable
             Dim dtTotalFeedBack As New DataTable
             ' The summary is built for every Type, including one that matched no list case above.

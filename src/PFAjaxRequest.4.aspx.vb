@@ -24,8 +24,6 @@ Partial Class PFAjaxRequest
     Private Sub FB_GetFeedBacks(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional ByVal Status As String = "All", Optional ByVal chkPending As String = "", Optional ByVal chkCompleted As String = "")
         Dim gf As New GenFunction
         Dim objPatientSBLL As New Cylaza.Mediware.CAS.Domain.PatientFeedBackBLL
-        Dim objOpDtlBLL As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
-        Dim objAppointmentBll As New AppointmentBLL
         Dim sb As New StringBuilder
         Dim objSettings As Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim currentdate As Date
@@ -40,9 +38,6 @@ Partial Class PFAjaxRequest
 
         objSettings = New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objCRD As New HospitalSettingsDto
-        Dim objReference As New Cylaza.Mediware.CAS.Domain.ReferenceBLL
-        Dim objInvestigation As New InvestigationBLL
-        Dim objDoctor As New DoctorBLL
 
         Try
             dtOutPatientDetails = New DataTable
@@ -136,7 +131,6 @@ Partial Class PFAjaxRequest
             sb.AppendLine("     </thead>")
             sb.AppendLine("     <tbody >")
             Dim dtrow As DataRow
-            Dim ipNo As String
 
             cnt = 0
             dtPending = New DataTable
@@ -447,7 +441,6 @@ Partial Class PFAjaxRequest
             ' of 3 and a Total of 13.
             Dim Grandcount As Integer = 0
             Dim intNondiscTotal As Integer = 0
-            ipNo = ""
 
             Dim dtpndngAll As DataTable = New DataTable
             dtpendingcount = 0

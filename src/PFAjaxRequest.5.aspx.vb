@@ -24,15 +24,11 @@ Partial Public Class PFAjaxRequest
     ''' no date columns.
     ''' </summary>
     Private Sub FB_GetPendingFeedBacksForCancel(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional ByVal PatientId As String = "", Optional Flag As String = "", Optional ByVal Mode As String = "")
-        Dim MyFb As New PatientFeedBackBLL, OpDeatils As New OutPatientBLL, AppMngr As New AppointmentBLL
-        Dim AppTable As New DataTable, consult As New DataTable
+        Dim MyFb As New PatientFeedBackBLL
+        Dim AppTable As New DataTable
         Dim sbContent As New StringBuilder
         Dim StartDate As DateTime, EndDate As DateTime, Fn As New GenFunction, patBll As New PatientBLL, SettMngr As New SettingsBLL, HospSett As New HospitalSettingsDto
-        Dim RefMngr As New ReferenceBLL
-        Dim Status As String = ""
         Dim Row As Integer = 0
-        Dim InvestMngr As New InvestigationBLL
-        Dim DocMngr As New DoctorBLL
         Try
             ' A blank or unparseable FromDate falls back to today. Dates must be dd/MM/yyyy.
             If (FromDate = "") Then StartDate = DateTime.Today Else If (Not Fn.ConvertToDate(FromDate, StartDate, "dd/MM/yyyy")) Then StartDate = DateTime.Today
@@ -116,7 +112,6 @@ Partial Public Class PFAjaxRequest
                     sbContent.AppendLine("<td>" & HtmlText(dr("fb_AdmnDate")) & "</td>")
                     sbContent.AppendLine("<td>" & HtmlText(dr("fb_DiscDate")) & "</td>")
                 End If
-                Status = ""
                 ' The first match wins, so a row flagged pending shows Pending whatever its action
                 ' or cancel flags say.
                 If dr!fb_PendStatus = "Y" Then
@@ -134,7 +129,6 @@ Partial Public Class PFAjaxRequest
                 ' checkbox.
                 sbContent.AppendLine("<td>   <input type ='hidden' id='hdnPfbSlNo' value='" & HtmlText(dr("fb_pfbSlNo")) & "' /></td>")
 
-                Status = ""
 
                 sbContent.AppendLine("</tr>")
             Next

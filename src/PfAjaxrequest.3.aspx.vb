@@ -15,19 +15,12 @@ Partial Public Class PFAjaxRequest
         Dim Dt As Date
         Dim T As Date
         Dim pfBll As New PatientFeedBackBLL
-        Dim OpBll As New OutPatientBLL
-        Dim appBll As New AppointmentBLL
         Dim dtF As New DataTable
         Dim dtApp As New DataTable
         Dim StrListCount As New System.Text.StringBuilder
         Dim GroupCount As Integer = 0
-        Dim pBll As New PatientBLL
         Dim setBll As New SettingsBLL
         Dim hospset As New HospitalSettingsDto
-        Dim ReferBll As New ReferenceBLL
-        Dim inv As New InvestigationBLL
-        Dim docBLL As New DoctorBLL
-        Dim dtCons As New DataTable
         'Change on 26-Sep-2014 - 
 
         Dim IsSearch As Integer
@@ -210,7 +203,6 @@ Partial Public Class PFAjaxRequest
 
             Dim wTotal As Integer = 0
             Dim wCount As Integer = 0
-            Dim DocName As String = ""
             Dim dtS As New DataTable
             dtS = pfBll.GetFeedBackList(Session("UserCode"), Dt, T, Type, "", "", "", "")
             dtApp = pfBll.GetFeedBackList(Session("UserCode"), Dt, T, Type, "PAll", "", "", "")

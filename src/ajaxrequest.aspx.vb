@@ -37,33 +37,21 @@ Partial Public Class PFAjaxRequest
         Dim genclass As New GenFunction
         Dim objPatientFeedbackBLL As New Domain.PatientFeedBackBLL
 
-        Dim OutPatientCount As Integer
-        Dim objOutPatientBLL As New Domain.OutPatientBLL
-        Dim objAppBLL As New Domain.AppointmentBLL
 
-        Dim strAppointmentdate As String
 
         Dim objHosSetDto As HospitalSettingsDto
 
-        Dim objInPatientBLL As New Domain.InPatientBLL
 
         Dim dtInPatients As New DataTable
         Dim dtAppList As New DataTable
-        Dim dtApp As New DataTable
         Dim strBuild As New StringBuilder
-        Dim objRefBLL As Domain.ReferenceBLL
         Dim objSetBLL As Domain.SettingsBLL
-        Dim objInvestBLL As Domain.InvestigationBLL
-        Dim objDocBLL As Domain.DoctorBLL
         Dim fromdatereq As Date
         Dim count As Integer = 0
         Dim age As String
         Dim style As String = ""
         objSetBLL = New Domain.SettingsBLL
         objHosSetDto = New HospitalSettingsDto
-        objRefBLL = New Domain.ReferenceBLL
-        objInvestBLL = New Domain.InvestigationBLL
-        objDocBLL = New Domain.DoctorBLL
         Try
 
             ' An empty FromDate falls back to today.
@@ -277,7 +265,6 @@ Partial Public Class PFAjaxRequest
                         strBuild.AppendLine("<td>" & HttpUtility.HtmlEncode(drIP("AdmitDate")) & "</td>")
                         style = ""
                         strBuild.AppendLine("<td></td>")
-                        Dim strrequired As String = ""
 
 
                         strBuild.AppendLine("<td style='text-align: center;'>" & HttpUtility.HtmlEncode(drIP("count")) & "</td>")

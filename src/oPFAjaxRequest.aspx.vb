@@ -13,10 +13,6 @@ Partial Public Class PFAjaxRequest
 
         'here we are receiving you request what you want to do
         Try
-            Dim strDoctor As String = ""
-            Dim strCustomer As String = ""
-            Dim strAppDate As String = ""
-            Dim strPtNo As String = ""
 
             ' Len of a missing session value is 0, so an absent UserCode counts as expired. The
             ' reply is plain text, not a fragment, so callers must check for it.
@@ -214,7 +210,6 @@ Partial Public Class PFAjaxRequest
     Private Sub Packagebooking(ByVal pdate As String)
         Dim objGenFunc As New GenFunction
         Dim objpCtl As New PackagebookingBLL
-        Dim dt As New DataTable
         Dim dtpacdata As DataTable
         Dim strSB As New Text.StringBuilder
         Dim daDate As Date

@@ -76,13 +76,11 @@ Partial Public Class PFAjaxRequest
     Private Sub OP_VisitList(ByVal mhcode As String, ByVal opdcode As String, ByVal vscstatus As String, ByVal appdate As Date)
         Dim objGen As New GenFunction
         Dim objconsult As New OpConsultBLL
-        Dim objconsult1 As New Cylaza.Mediware.CAS.Domain.OpConsultBLL
         Dim dtdocclinic As New DataTable
         Dim dtpat As New DataTable
-        Dim dtdoc As New DataTable
         Dim strList As New System.Text.StringBuilder
         Try
-            dtdocclinic = objconsult1.GetOutPatientListconsulting("0", appdate, appdate, Session("UserCode"))
+            dtdocclinic = objconsult.GetOutPatientListconsulting("0", appdate, appdate, Session("UserCode"))
             strList.AppendLine("<div id='arrivedDiv'>")
             strList.AppendLine(" <asp:UpdatePanel ID='UpdatePanel1' runat='server'><ContentTemplate><div class='spacerdiv'></div>")
             strList.AppendLine("<asp:Repeater ID='rptconsultroom' runat='server'><HeaderTemplate>")
@@ -100,7 +98,6 @@ Partial Public Class PFAjaxRequest
                         gender = "Other"
                     End If
                     dtpat = objconsult.Pat_details(c("PT_NO"))
-                    dtdoc = objconsult.doc_details(c("DO_CODE"))
                     strList.AppendLine("<tr>")
                     strList.AppendLine("<td style='overflow:  hidden;  text-overflow: ellipsis;max-width: 80px;white-space: nowrap;' title='" & HtmlText(c("SAC_ALIAS") & " " & c("PATIENTNAME")) & "'>")
                     strList.AppendLine(HtmlText(c("SAC_ALIAS") & " " & c("PATIENTNAME")) + "</td>")
@@ -124,7 +121,6 @@ Partial Public Class PFAjaxRequest
                 Dim gender As String = ""
                 If c("VSC_STATUS") = "C" Then
                     dtpat = objconsult.Pat_details(c("PT_NO"))
-                    dtdoc = objconsult.doc_details(c("DO_CODE"))
                     If c("PTC_SEX") = "M" Then
                         gender = "Male"
                     ElseIf c("PTC_SEX") = "F" Then

@@ -137,17 +137,10 @@ Partial Class PFAjaxRequest
     End Sub
 
     Private Sub SearchEmployee(ByVal empCode As String, ByVal empName As String, ByVal type As String)
-        Dim obj As New GenFunction
-        Dim dt As New Data.DataTable
-        Dim ocurrdate As Date = Date.Today
         Dim sbimp As New StringBuilder
-        Dim sReturn As String = ""
         Dim ivIm As Integer = 0
         Dim sImport As String = ""
-        Dim oSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
-        Dim ohdto As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
         Dim oBillBLL As New Cylaza.Mediware.CAS.Domain.OPBillBLL
-        Dim ocbll As New Cylaza.Mediware.CAS.Domain.PatientBLL
         Try
             Dim dtsearch As New Data.DataTable
 

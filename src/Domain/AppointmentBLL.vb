@@ -1,4 +1,0 @@
-Namespace Cylaza.Mediware.CAS.Domain
-    Public Class AppointmentBLL
-    End Class
-End Namespace

@@ -1,4 +1,0 @@
-Namespace Cylaza.Mediware.CAS.Domain
-    Public Class OutPatientBLL
-    End Class
-End Namespace
