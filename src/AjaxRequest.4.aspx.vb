@@ -169,9 +169,6 @@ Partial Class PFAjaxRequest
             Dim objregister As New RegistrationBLL
             sthtml = New StringBuilder
 
-            If DefaultDoctor = "" Then
-                DefaultDoctor = ""
-            End If
             objds = objregister.GetrefDoctor(rhcode, sWord, DefaultDoctor)
             If Not objds Is Nothing AndAlso objds.Rows.Count > 0 Then
                 sthtml.AppendLine("<Ul>")

@@ -17,11 +17,8 @@ Partial Public Class PFAjaxRequest
             Dim _FromDate As Date
             Dim _ToDate As Date
             Dim objMenu As New MenuBLL
-            ' The rights table is stored in ViewState before any screen is built. The App branch
-            ' reads it back from there to decide which action buttons to emit, so this must run
-            ' first.
+            ' The App branch reads the rights table to decide which action buttons to emit.
             Dim dt_Rights As DataTable = objMenu.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "OP", "S", "")
-            Me.ViewState("Rights") = dt_Rights
 
             Dim _GenFun As New GenFunction
             ' An empty or unparseable FromDate falls back to today. The range is never left unset.
@@ -382,10 +379,7 @@ Partial Public Class PFAjaxRequest
                             _objstr.AppendLine("<td></td>")
                         End If
                         If Not IsDBNull(objrow("ConsultStartTime")) Then
-                            ' ConsultStartTime is read into a DateTime before formatting. Null
-                            ' gives a non-breaking space instead.
-                            Dim tmpTime As DateTime = objrow("ConsultStartTime")
-                            _objstr.AppendLine("<td>" & _GenFun.GetLocalTime(tmpTime, "hh:mm:ss tt") & "</td>")
+                            _objstr.AppendLine("<td>" & _GenFun.GetLocalTime(objrow("ConsultStartTime"), "hh:mm:ss tt") & "</td>")
                         Else
                             _objstr.AppendLine("<td>&nbsp;</td>")
                         End If
@@ -436,9 +430,7 @@ Partial Public Class PFAjaxRequest
                         ' when vsc_reopenstatus is "C".
                         Select Case objrow("VSC_STATUS")
                             Case = "C", "V"
-                                If objrow("VSC_STATUS") = "C" Or objrow("VSC_STATUS") = "V" Then
-                                    _objstr.AppendLine("<td><div class='Consulted RowLegend'>Consulted</div>" & strReopenStatus & "</td>")
-                                End If
+                                _objstr.AppendLine("<td><div class='Consulted RowLegend'>Consulted</div>" & strReopenStatus & "</td>")
                             Case = "O"
                                 _objstr.AppendLine("<td><div class='Completed RowLegend'>Completed</div>" & strReopenStatus & "</td>")
                             Case Else
@@ -542,7 +534,6 @@ Partial Public Class PFAjaxRequest
                         strInfo = ""
                         strStatus = ""
                         Dim strAge As String = ""
-                        strAge = ""
                         If Not IsDBNull(objrow("YEARAGE")) AndAlso objrow("YEARAGE") > 0 Then
                             strAge = "<span style='color:orangered;'>" & objrow("YEARAGE") & "</span>" & "Y "
                         End If
@@ -621,7 +612,7 @@ Partial Public Class PFAjaxRequest
                                 visitDate = visitDate & "data-mhcode='" & objrow("APBK_APPHOSPITALCODE") & "' "
 
                                 ''----------------------------------Mark Arrival button------------------------------------------
-                                If CType(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_MARK_ARRIVAL'").Count > 0 Then
+                                If dt_Rights.Select("CMENU_UNIQUEID='ALLOW_MARK_ARRIVAL'").Count > 0 Then
                                     ' The button is shown only when the rights table loaded at the
                                     ' top contains ALLOW_MARK_ARRIVAL. Without that right an empty
                                     ' cell keeps the row at 13 cells.
@@ -638,7 +629,7 @@ Partial Public Class PFAjaxRequest
                                 Else
                                     visitDate = "data-apbkslno='" & objrow("APBK_SLNO") & "' "
                                     ''-----------------------------Cancel visit  button ------------------------------
-                                    If CType(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And _GenFun.GetDateString(objrow("APBK_APPDATE"), "yyyy/MM/dd") <= _GenFun.GetDateString(Date.Today, "yyyy/MM/dd") Then
+                                    If dt_Rights.Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And _GenFun.GetDateString(objrow("APBK_APPDATE"), "yyyy/MM/dd") <= _GenFun.GetDateString(Date.Today, "yyyy/MM/dd") Then
                                         ' The cancel button requires the ALLOW_CANCEL_VISIT right.
                                         ' It carries only the booking serial number, unlike the
                                         ' arrival button, which carries the full set of booking
@@ -672,7 +663,7 @@ Partial Public Class PFAjaxRequest
 
                     ' The Manage Appointments button sits outside the table and depends only on
                     ' the ALLOW_MANAGE_APPOINTMENT right.
-                    If CType(Me.ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_MANAGE_APPOINTMENT'").Count > 0 Then
+                    If dt_Rights.Select("CMENU_UNIQUEID='ALLOW_MANAGE_APPOINTMENT'").Count > 0 Then
                         _objstr.AppendLine("    <input type='button' id='btnNewApp' value='Manage Appointments' class='NewButton' style='margin-right:15%'/>")
                     End If
 

@@ -91,20 +91,20 @@ Partial Class PFAjaxRequest
                    " And TO_DATE ('" & dtToDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " 23:59:59',  'dd/MM/yyyy hh24:mi:ss') " & " "
             End If
             ' A bill number of "0" counts as no filter, the same as blank.
-            If billno.ToString.Trim.Length > 0 And billno.ToString <> "0" Then
+            If billno.Trim.Length > 0 And billno <> "0" Then
                 StrWhere = StrWhere & " and OPBILLMAST.OP_NO ='" & billno.Replace("'", "''") & "'  "
             End If
-            If ptNo.ToString.Trim.Length > 0 And ptNo.ToString <> "0" Then
+            If ptNo.Trim.Length > 0 And ptNo <> "0" Then
                 ' The patient number is normalised before a substring match, so a partial number
                 ' can match several patients.
                 ptNo = oPatientBll.PatientNumberConvert(ptNo.Trim())
                 StrWhere = StrWhere & " and OPBILLMAST.PT_NO Like ('%" & ptNo.Replace("'", "''") & "%')  "
             End If
-            If ptName.ToString.Trim.Length > 0 And ptName.ToString <> "0" Then
+            If ptName.Trim.Length > 0 And ptName <> "0" Then
                 ' Only the search text is upper-cased; PTC_PTNAME is compared as stored.
                 StrWhere = StrWhere & " and PATIENT.PTC_PTNAME Like Upper('%" & ptName.Replace("'", "''") & "%')  "
             End If
-            If type.ToString.Trim.Length > 0 And net.ToString <> "" Then
+            If type.Trim.Length > 0 And net <> "" Then
                 Dim netValue As Decimal
                 ' The operator must be on this list and the amount must parse as an invariant
                 ' decimal before either is put into the SQL. Anything else drops the amount filter
@@ -115,10 +115,10 @@ Partial Class PFAjaxRequest
                 End If
             End If
             ' "--Select--" is the list placeholder and counts as no filter.
-            If customer.ToString.Trim.Length > 0 And customer.ToString() <> "--Select--" Then
+            If customer.Trim.Length > 0 And customer <> "--Select--" Then
                 StrWhere = StrWhere & " and OPBILLMAST.Cu_Code = '" & customer.Replace("'", "''") & "' "
             End If
-            If billserial.ToString.Trim.Length > 0 And billserial.ToString() <> "--Select--" Then
+            If billserial.Trim.Length > 0 And billserial <> "--Select--" Then
                 StrWhere = StrWhere & " and OPBILLMAST.Bl_Code = '" & billserial.Replace("'", "''") & "' "
             End If
             ' The doctor code is read from the request rather than taken as a parameter, and it is
@@ -171,7 +171,7 @@ Partial Class PFAjaxRequest
                         html.AppendLine("<td class='TAL W2'>" & j & "</td>")
                         ' CDate parses the string form of OPD_DATE with the current culture. A
                         ' null date gives an empty string, which throws and ends the whole search.
-                        html.AppendLine("<td>" & CDate(dr.Item("OPD_DATE").ToString()).ToString("dd/MM/yyyy") & " <input id='vscslno' type='hidden'  data-vscslno='" & HtmlText(dr.Item("OP_VISTNO")) & "' class ='noclass' /></td>")
+                        html.AppendLine("<td>" & CDate(dr.Item("OPD_DATE")).ToString("dd/MM/yyyy") & " <input id='vscslno' type='hidden'  data-vscslno='" & HtmlText(dr.Item("OP_VISTNO")) & "' class ='noclass' /></td>")
                         html.AppendLine("<td>" & HtmlText(dr.Item("OP_NO")) & " <input id='opcslno' type='hidden'  data-opcslno='" & HtmlText(dr.Item("OPC_SLNO")) & "' class ='noclass' value='" & HtmlText(dr.Item("OPC_SLNO")) & "' />   </td>")
                         ' Codes not listed here, and nulls, write an empty cell, so the row keeps
                         ' the header's columns.
@@ -201,10 +201,10 @@ Partial Class PFAjaxRequest
 
                         ' TriState.False turns off digit grouping. With HospitalDecimal 2, an
                         ' amount of 1234.5 prints as "1234.50".
-                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("PTPAYABLE"), CInt(oHospsetting.HospitalDecimal), TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
-                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_CREDIT"), CInt(oHospsetting.HospitalDecimal), TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
-                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_CRRECVD"), CInt(oHospsetting.HospitalDecimal), TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
-                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_NETAMT"), CInt(oHospsetting.HospitalDecimal), TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("PTPAYABLE"), oHospsetting.HospitalDecimal, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_CREDIT"), oHospsetting.HospitalDecimal, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_CRRECVD"), oHospsetting.HospitalDecimal, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_NETAMT"), oHospsetting.HospitalDecimal, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                         If dr.Item("OPN_CANCEL").ToString = "C" Then
                             html.AppendLine("<td><div class='Cancelled RowLegend'>Cancelled</div></td>")
                         Else
@@ -278,7 +278,7 @@ Partial Class PFAjaxRequest
                         html.AppendLine("<td style='width:5px' ></td>")
                         html.AppendLine("<td>" & j & "</td>")
                         html.AppendLine("<td style='width:5px'></td>")
-                        html.AppendLine("<td>" & CDate(dr.Item("OPD_DATE").ToString()).ToString("dd/MM/yyyy") & " <input id='vscslno' type='hidden'  data-vscslno='" & HtmlText(dr.Item("OP_VISTNO")) & "' class ='noclass' /></td>")
+                        html.AppendLine("<td>" & CDate(dr.Item("OPD_DATE")).ToString("dd/MM/yyyy") & " <input id='vscslno' type='hidden'  data-vscslno='" & HtmlText(dr.Item("OP_VISTNO")) & "' class ='noclass' /></td>")
                         html.AppendLine("<td style='width:5px'></td>")
 
                         html.AppendLine("<td>" & HtmlText(dr.Item("OP_NO")) & " <input id='opcslno' type='hidden'  data-opcslno='" & HtmlText(dr.Item("OPC_SLNO")) & "' class ='noclass' value='" & HtmlText(dr.Item("OPC_SLNO")) & "' />   </td>")
@@ -325,7 +325,7 @@ Partial Class PFAjaxRequest
 
                         html.AppendLine("        <td>&nbsp;&nbsp;</td>")
 
-                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_NETAMT"), CInt(oHospsetting.HospitalDecimal), TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                        html.AppendLine("<td class='CBillTd' style='text-align:right;'>" & FormatNumber(dr.Item("OPN_NETAMT"), oHospsetting.HospitalDecimal, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                         html.AppendLine("<td style='width:5px'></td>")
 
                         html.AppendLine("<td style='width:5px'></td>")

@@ -79,7 +79,7 @@ Partial Public Class PFAjaxRequest
                 Sb.AppendLine(HttpUtility.HtmlEncode(DR("SA_CODE").ToString().Replace(".", "")) & ". " & HttpUtility.HtmlEncode(Convert.ToString(DR("PTC_PTNAME"))) & "</td>")
                 ' A null TotAmount makes CDec throw; the catch then logs it and the page gets no
                 ' table for the whole range.
-                Sb.AppendLine("<td style='text-align: right;'>" & FormatNumber(CDec(DR("TotAmount")), Convert.ToInt32(decimalCount)) & "</td>")
+                Sb.AppendLine("<td style='text-align: right;'>" & FormatNumber(CDec(DR("TotAmount")), decimalCount) & "</td>")
                 Sb.AppendLine("<td align='center'>" & HttpUtility.HtmlEncode(Convert.ToString(DR("USC_NAME"))) & "</td>")
                 ' The DBNull check must stay first; only "C" and "P" show a status, and any other
                 ' value leaves the cell empty.
@@ -178,7 +178,7 @@ Partial Public Class PFAjaxRequest
                 ' The amount shown is the net amount plus tax, e.g. 100.00 net and 5.00 tax show
                 ' as 105 at zero decimals. A null in either column makes CDec throw, and then only
                 ' the log entry is written.
-                Sb.AppendLine("<td style='text-align: right;'>" & FormatNumber(CDec(DR("RFN_NETAMT")) + CDec(DR("RFN_TOTTAX")), Convert.ToInt32(decimalCount)) & "</td>")
+                Sb.AppendLine("<td style='text-align: right;'>" & FormatNumber(CDec(DR("RFN_NETAMT")) + CDec(DR("RFN_TOTTAX")), decimalCount) & "</td>")
                 Sb.AppendLine("<td align='center'>" & HttpUtility.HtmlEncode(Convert.ToString(DR("USC_NAME"))) & "</td>")
                 If IsDBNull(DR("RFC_CANCEL")) Then
                     Sb.AppendLine("<td align='center' style='color:red'></td>")

@@ -5,7 +5,7 @@ Imports Cylaza.Mediware.Core.CommonBLL
 Partial Class PFAjaxRequest
     Inherits System.Web.UI.Page
 
-    Private decimalCount As Decimal
+    Private decimalCount As Integer
 
     Private Sub GetDepartment(ByVal mhCode As String, Optional ByVal sWord As String = "")
 
@@ -206,7 +206,7 @@ Partial Class PFAjaxRequest
                 sb.AppendLine("<td class='TAL W2'>" & i & "</td>")
                 sb.AppendLine("<td  class='TAL'>" & r1("BillNo").ToString.Trim() & "</td>")
                 sb.AppendLine("<td  class='TAL'>" & r1("RO_NO") & "<input id='hdnrfslno' type='hidden'  data-rfslno='" & r1("ROC_SLNO") & "' class ='noclass' /></td>")
-                sb.AppendLine("<td  class='TAL'>" & CDate(r1("ROD_DATE").ToString()).ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture) & "</td>")
+                sb.AppendLine("<td  class='TAL'>" & CDate(r1("ROD_DATE")).ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture) & "</td>")
 
                 If r1("ROC_CACR").ToString() = "C" Then
                     sb.AppendLine("<td  class='TAL'>Cash</td>")
@@ -215,7 +215,7 @@ Partial Class PFAjaxRequest
                 End If
                 sb.AppendLine("<td  class='TAL'>" & r1("PT_NO") & "</td>")
                 sb.AppendLine("<td  class='TAL'>" & HtmlText(r1("SAC_ALIAS")) & " " & HtmlText(r1("PTC_PTNAME")) & "</td>")
-                sb.AppendLine("<td class='TAR W10' >" & FormatNumber(r1("RON_NETAMT"), CInt(decimalCount)) & "</td>")
+                sb.AppendLine("<td class='TAR W10' >" & FormatNumber(r1("RON_NETAMT"), decimalCount) & "</td>")
                 If r1("ROC_CANCEL").ToString() = "C" Then
                     sb.AppendLine("<td class='TAL' style='color:red ;padding-left:10px'>Cancelled</td>")
                 Else

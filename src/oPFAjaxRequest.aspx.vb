@@ -28,7 +28,7 @@ Partial Public Class PFAjaxRequest
             ' outer Catch logs it, and nothing is written back.
             objHospDto = objHoscBll.Retrieve(HospCriteria)(0)
             ' This is set before dispatch so every handler sees the hospital's decimal setting.
-            Me.decimalCount = Convert.ToDecimal(objHospDto.HospitalDecimal)
+            Me.decimalCount = objHospDto.HospitalDecimal
 
             Dim Request_Value As String = Request("ReqType")
 

@@ -29,15 +29,15 @@ Partial Public Class PFAjaxRequest
             If (BillListdt.Rows.Count > 0) Then
                 For i = 0 To BillListdt.Rows.Count - 1
                     sb.AppendLine("<tr><td class='TAL W2'>" & (i + 1).ToString() & "</td><td class='TAL' style='white-space: pre-wrap;'>" & BillListdt.Rows(i)("PCC_DESC").ToString() & "</td>")
-                    sb.AppendLine("<td class='TAR W10'>" & FormatNumber(IIf(BillListdt.Rows(i)("gross").ToString() <> "", BillListdt.Rows(i)("gross").ToString(), 0), Convert.ToInt32(decimalCount)) & "</td><td class='TAR W10' >" & FormatNumber(IIf(BillListdt.Rows(i)("OPDN_DISCOUNT").ToString() <> "", BillListdt.Rows(i)("OPDN_DISCOUNT").ToString(), 0), Convert.ToInt32(decimalCount)) & "</td>")
-                    sb.AppendLine("<td class='TAR W10'>" & FormatNumber(IIf(BillListdt.Rows(i)("OPDN_REFUND").ToString() <> "", BillListdt.Rows(i)("OPDN_REFUND").ToString(), 0), Convert.ToInt32(decimalCount)) & "</td>")
-                    sb.AppendLine("<td class='TAR W10' >" & FormatNumber(IIf(BillListdt.Rows(i)("net").ToString() <> "", BillListdt.Rows(i)("net").ToString(), 0), Convert.ToInt32(decimalCount)) & "</td></tr>")
+                    sb.AppendLine("<td class='TAR W10'>" & FormatNumber(IIf(BillListdt.Rows(i)("gross").ToString() <> "", BillListdt.Rows(i)("gross").ToString(), 0), decimalCount) & "</td><td class='TAR W10' >" & FormatNumber(IIf(BillListdt.Rows(i)("OPDN_DISCOUNT").ToString() <> "", BillListdt.Rows(i)("OPDN_DISCOUNT").ToString(), 0), decimalCount) & "</td>")
+                    sb.AppendLine("<td class='TAR W10'>" & FormatNumber(IIf(BillListdt.Rows(i)("OPDN_REFUND").ToString() <> "", BillListdt.Rows(i)("OPDN_REFUND").ToString(), 0), decimalCount) & "</td>")
+                    sb.AppendLine("<td class='TAR W10' >" & FormatNumber(IIf(BillListdt.Rows(i)("net").ToString() <> "", BillListdt.Rows(i)("net").ToString(), 0), decimalCount) & "</td></tr>")
                     grossamt += Convert.ToDouble(IIf(BillListdt.Rows(i)("gross").ToString() <> "", BillListdt.Rows(i)("gross").ToString(), 0))
                     disamt += Convert.ToDouble(IIf(BillListdt.Rows(i)("OPDN_DISCOUNT").ToString() <> "", BillListdt.Rows(i)("OPDN_DISCOUNT").ToString(), 0))
                     refamt += Convert.ToDouble(IIf(BillListdt.Rows(i)("OPDN_REFUND").ToString() <> "", BillListdt.Rows(i)("OPDN_REFUND").ToString(), 0))
                     netamt += Convert.ToDouble(IIf(BillListdt.Rows(i)("net").ToString() <> "", BillListdt.Rows(i)("net").ToString(), 0))
                 Next
-                sb.AppendLine("<tr><td  class='TAL W2' colspan='2' style ='padding-left :8%;font-size:13px;font-weight:bold;'>Total </td><td class='TAR W10' >" & FormatNumber(grossamt, Convert.ToInt32(decimalCount)) & "</td><td class='TAR W10' >" & FormatNumber(disamt, Convert.ToInt32(decimalCount)) & "</td><td class='TAR W10' >" & FormatNumber(refamt, Convert.ToInt32(decimalCount)) & "</td><td class='TAR W10' >" & FormatNumber(netamt, Convert.ToInt32(decimalCount)) & "</td></tr>")
+                sb.AppendLine("<tr><td  class='TAL W2' colspan='2' style ='padding-left :8%;font-size:13px;font-weight:bold;'>Total </td><td class='TAR W10' >" & FormatNumber(grossamt, decimalCount) & "</td><td class='TAR W10' >" & FormatNumber(disamt, decimalCount) & "</td><td class='TAR W10' >" & FormatNumber(refamt, decimalCount) & "</td><td class='TAR W10' >" & FormatNumber(netamt, decimalCount) & "</td></tr>")
             End If
             sb.AppendLine("</tbody></table>")
             Response.Write(sb.ToString())

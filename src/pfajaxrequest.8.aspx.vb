@@ -144,28 +144,28 @@ Partial Class PFAjaxRequest
         Try
             Dim dtsearch As New Data.DataTable
 
-            If type.ToString().Trim() = "A" Then
+            If type.Trim() = "A" Then
                 If empCode.ToString().Trim().Length > 0 And empCode.ToString <> "" Then
                     sImport = sImport + " And Upper(Employmast.Emc_Alias) Like ('%" + empCode.ToUpper.Replace("'", "''") + "%')  "
                 End If
                 If empName.ToString.Trim.Length > 0 And empName.ToString <> "" Then
                     sImport = sImport + " And Upper(Employmast.Emc_Name) Like ('%" + empName.ToUpper.Replace("'", "''") + "%')  "
                 End If
-            ElseIf type.ToString().Trim() = "X" Then
+            ElseIf type.Trim() = "X" Then
                 If empCode.ToString().Trim().Length > 0 And empCode.ToString <> "" Then
                     sImport = sImport + " And Upper(Employmast.Emc_Alias) = ('" + empCode.ToUpper.Replace("'", "''") + "')  "
                 End If
                 If empName.ToString.Trim.Length > 0 And empName.ToString <> "" Then
                     sImport = sImport + " And Upper(Employmast.Emc_Name) = ('" + empName.ToUpper.Replace("'", "''") + "')  "
                 End If
-            ElseIf type.ToString().Trim() = "S" Then
+            ElseIf type.Trim() = "S" Then
                 If empCode.ToString().Trim().Length > 0 And empCode.ToString <> "" Then
                     sImport = sImport + " And Upper(Employmast.Emc_Alias) Like ('" + empCode.ToUpper.Replace("'", "''") + "%')  "
                 End If
                 If empName.ToString.Trim.Length > 0 And empName.ToString <> "" Then
                     sImport = sImport + " And Upper(Employmast.Emc_Name) Like ('" + empName.ToUpper.Replace("'", "''") + "%')  "
                 End If
-            ElseIf type.ToString().Trim() = "E" Then
+            ElseIf type.Trim() = "E" Then
                 If empCode.ToString().Trim().Length > 0 And empCode.ToString <> "" Then
                     sImport = sImport + " And Upper(Employmast.Emc_Alias) Like ('%" + empCode.ToUpper.Replace("'", "''") + "')  "
                 End If
@@ -196,7 +196,7 @@ Partial Class PFAjaxRequest
                 sbimp.AppendLine("<tr>")
                 sbimp.AppendLine("<td class='TAL W2'>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(iDr("Emc_Alias"))) & "</td>")
                 sbimp.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(iDr("Emc_Name"))) & " </td>")
-                sbimp.AppendLine("<td>" & CDate(iDr("Emd_Doj").ToString()).ToString("dd/MM/yyyy") & "</td>")
+                sbimp.AppendLine("<td>" & CDate(iDr("Emd_Doj")).ToString("dd/MM/yyyy") & "</td>")
                 sbimp.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(iDr("Dsc_Desc"))) & "<input id='emnage' type='hidden'  data-emnage='" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(iDr("Emn_Ageyrs"))) & "' class ='noclass' /></td>")
                 sbimp.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(iDr("Dpc_Desc"))) & "</td>")
                 sbimp.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(iDr("Coc_Name"))) & "</td>")

@@ -77,8 +77,8 @@ Partial Public Class PFAjaxRequest
                         ' The fifth FormatNumber argument turns digit grouping off, so amounts in
                         ' the rows print without thousands separators. The footer totals keep the
                         ' default grouping.
-                        sbAdvDetailHistory = sbAdvDetailHistory.Replace("[AdvAmt]", FormatNumber(dtrow("ARN_AMOUNT"), Convert.ToInt32(decimalCount), , , TriState.False))
-                        sbAdvDetailHistory = sbAdvDetailHistory.Replace("[RefAmt]", FormatNumber(dtrow("ARN_REFUND"), Convert.ToInt32(decimalCount), , , TriState.False))
+                        sbAdvDetailHistory = sbAdvDetailHistory.Replace("[AdvAmt]", FormatNumber(dtrow("ARN_AMOUNT"), decimalCount, , , TriState.False))
+                        sbAdvDetailHistory = sbAdvDetailHistory.Replace("[RefAmt]", FormatNumber(dtrow("ARN_REFUND"), decimalCount, , , TriState.False))
 
                         decAdvAmt = dtrow("ARN_AMOUNT")
                         decRefundAmt = dtrow("ARN_REFUND")
@@ -98,7 +98,7 @@ Partial Public Class PFAjaxRequest
                             ' Bill dates are shown as day/month/year with 12-hour time and an
                             ' AM/PM marker.
                             sbAdvDetailHistory.AppendLine("<td>" & objGenFun.GetDateString(dtrow("BILLDATE"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
-                            sbAdvDetailHistory.AppendLine("<td style='text-align:right;padding-right:10px;'>" & FormatNumber(dtrow("OAC_AMOUNT"), Convert.ToInt32(decimalCount), , , TriState.False) & "</td>")
+                            sbAdvDetailHistory.AppendLine("<td style='text-align:right;padding-right:10px;'>" & FormatNumber(dtrow("OAC_AMOUNT"), decimalCount, , , TriState.False) & "</td>")
                             sbAdvDetailHistory.AppendLine("</tr>")
                             ' Settled is the sum of the bill amounts.
                             decSettledAmt += CDec(dtrow("OAC_AMOUNT"))
@@ -135,16 +135,16 @@ Partial Public Class PFAjaxRequest
             sbAdvDetailHistory.AppendLine("<table style='width:100%;'>")
             sbAdvDetailHistory.AppendLine("<tr>")
             sbAdvDetailHistory.AppendLine("<td>Advance Amount : </td>")
-            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & (FormatNumber(decAdvAmt, Convert.ToInt32(decimalCount))) & "</td>")
+            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & (FormatNumber(decAdvAmt, decimalCount)) & "</td>")
 
             sbAdvDetailHistory.AppendLine("<td>Refund Amount : </td>")
-            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & (FormatNumber(decRefundAmt, Convert.ToInt32(decimalCount))) & "</td>")
+            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & (FormatNumber(decRefundAmt, decimalCount)) & "</td>")
 
             sbAdvDetailHistory.AppendLine("<td>Settled Amount : </td>")
-            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & FormatNumber(decSettledAmt, Convert.ToInt32(decimalCount)) & "</td>")
+            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & FormatNumber(decSettledAmt, decimalCount) & "</td>")
 
             sbAdvDetailHistory.AppendLine("<td>Balance Amount : </td>")
-            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & FormatNumber(decBalAmt, Convert.ToInt32(decimalCount)) & "</td>")
+            sbAdvDetailHistory.AppendLine("<td style='font-weight:bold;'>" & FormatNumber(decBalAmt, decimalCount) & "</td>")
             sbAdvDetailHistory.AppendLine("</tr>")
             sbAdvDetailHistory.AppendLine("</table>")
             sbAdvDetailHistory.AppendLine("</div>")
