@@ -38,7 +38,7 @@ Partial Class PFAjaxRequest
     '''  Binds the outlet  as div
     ''' </summary>
     Public Sub OP_ChartOutlet(ByVal hocode As String, ByVal seachval As String)
-        Dim oPPettyCashBll As New MRDChartIssueBLL
+        Dim oChartIssueBll As New MRDChartIssueBLL
         Dim dtOPBIll As New DataTable()
         Dim sbuser As New StringBuilder
         Try
@@ -47,7 +47,7 @@ Partial Class PFAjaxRequest
             ' doubled so the value stays inside its SQL literal. A null search value throws here,
             ' and the catch below logs it and writes nothing.
             Dim condtion As String = " OUTLET.OUC_MHCODE ='" & Strings.Replace(hocode, "'", "''") & "' and  OUTLET.OUC_DESC like '%" & seachval.ToUpper().Replace("'", "''") & "%'"
-            dtOPBIll = oPPettyCashBll.GetOutlet(condtion, False)
+            dtOPBIll = oChartIssueBll.GetOutlet(condtion, False)
             ' With no rows nothing is written, so the caller gets an empty body rather than an
             ' empty list.
             If dtOPBIll.Rows.Count > 0 Then

@@ -256,8 +256,8 @@ Partial Public Class PFAjaxRequest
 
             Response.Write(StrListCount.ToString())
         Catch ex As Exception
-            Dim projectError As New GenFunction
-            projectError.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Dim genFun As New GenFunction
+            genFun.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
@@ -288,8 +288,8 @@ Partial Public Class PFAjaxRequest
 
             Response.Write(strList.ToString)
         Catch ex As Exception
-            Dim projectError As New GenFunction
-            projectError.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Dim genFun As New GenFunction
+            genFun.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Sub
@@ -320,8 +320,8 @@ Partial Public Class PFAjaxRequest
 
             Response.Write(strList.ToString)
         Catch ex As Exception
-            Dim projectError As New GenFunction
-            projectError.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Dim genFun As New GenFunction
+            genFun.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Sub

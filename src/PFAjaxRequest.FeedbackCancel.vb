@@ -145,9 +145,9 @@ Partial Public Class PFAjaxRequest
             ' none of it.
             Response.Write(sbContent.ToString)
         Catch ex As Exception
-            Dim fact As New GenFunction
+            Dim genFun As New GenFunction
             ' Errors are logged with the method name and raw URL and are not rethrown.
-            fact.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " + ex.Message & " Exception Path : " + Current.Request.RawUrl, ex)
+            genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " + ex.Message & " Exception Path : " + Current.Request.RawUrl, ex)
         End Try
     End Sub
     Private Sub RunScript(ByVal Script As String, Optional ByVal addScriptTag As Boolean = False)

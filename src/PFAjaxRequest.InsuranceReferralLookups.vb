@@ -218,9 +218,4 @@ Partial Class PFAjaxRequest
 
 #End Region
 
-#Region "NewEMR"
-
-
-#End Region
-
 End Class

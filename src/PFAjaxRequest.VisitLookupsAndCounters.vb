@@ -233,12 +233,12 @@ Partial Public Class PFAjaxRequest
 
     End Sub
     Public Sub OP_GetBillDetails(ByVal ptno As String, ByVal vscslno As String)
-        Dim objBell As New Domain.OPVisitCloseBLL
+        Dim objBll As New Domain.OPVisitCloseBLL
         Dim dtBilldetails As New DataTable
         Dim strbuilder As New StringBuilder
         Dim iSlnum As Integer = 0
         Dim dTotal As Double = 0.0
-        dtBilldetails = objBell.GetBillDetails(vscslno, ptno)
+        dtBilldetails = objBll.GetBillDetails(vscslno, ptno)
         If dtBilldetails.Rows.Count > 0 Then
 
             strbuilder.AppendLine("    <table id='tblvisitbill'>")
