@@ -31,7 +31,7 @@ Partial Class PFAjaxRequest
         Dim objSettingsBLL As SettingsBLL
         Dim dtFrom As DateTime, dtTo As DateTime
         Dim RowCnt As Integer
-        Dim strFilterExp As String
+        Dim strAge As String
         Dim strPtLink As String = ""
         RowCnt = 0
         objSettingsBLL = New SettingsBLL
@@ -128,29 +128,28 @@ Partial Class PFAjaxRequest
                             strHTML.AppendLine(HtmlText(dr("PatientName")) & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;vertical-align: super;padding-right: 10px;margin-left:10px'>" & HtmlText(dr("count")) & "</span></td>")
                         End If
 
-                        ' strFilterExp is reused here as the age text. Years, months and days are
-                        ' each added only when non-null and above zero. For example, 34 years, 0
-                        ' months and 5 days gives "34Y 5D". If all three are empty or zero, the
-                        ' cell begins with " / ".
-                        strFilterExp = ""
+                        ' Years, months and days are each added to the age text only when non-null
+                        ' and above zero. For example, 34 years, 0 months and 5 days gives "34Y 5D".
+                        ' If all three are empty or zero, the cell begins with " / ".
+                        strAge = ""
                         If Not IsDBNull(dr("PTN_YEARAGE")) Then
                             If dr("PTN_YEARAGE") > 0 Then
-                                strFilterExp = "<span style='color:orangered;'>" & dr("PTN_YEARAGE") & "</span>" & "Y "
+                                strAge = "<span style='color:orangered;'>" & dr("PTN_YEARAGE") & "</span>" & "Y "
                             End If
                         End If
 
                         If Not IsDBNull(dr("PTN_MONTHAGE")) Then
                             If dr("PTN_MONTHAGE") > 0 Then
-                                strFilterExp = strFilterExp & "<span style='color:orangered;'>" & dr("PTN_MONTHAGE") & "</span>" & "M "
+                                strAge = strAge & "<span style='color:orangered;'>" & dr("PTN_MONTHAGE") & "</span>" & "M "
                             End If
                         End If
 
                         If Not IsDBNull(dr("PTN_DAYAGE")) Then
                             If dr("PTN_DAYAGE") > 0 Then
-                                strFilterExp = strFilterExp & "<span style='color:orangered;'>" & dr("PTN_DAYAGE") & "</span>" & "D"
+                                strAge = strAge & "<span style='color:orangered;'>" & dr("PTN_DAYAGE") & "</span>" & "D"
                             End If
                         End If
-                        strHTML.AppendLine("<td>" & strFilterExp & " / " & GetGender(dr("PTC_SEX")) & "</td>")
+                        strHTML.AppendLine("<td>" & strAge & " / " & GetGender(dr("PTC_SEX")) & "</td>")
 
                         If Not IsDBNull(dr("DoctorName")) Then
                             strHTML.AppendLine("<td >" & "Dr. " & HtmlText(dr("DoctorName")) & "</td>")
@@ -252,7 +251,6 @@ Partial Class PFAjaxRequest
                     strHTML.AppendLine("     </thead>")
                     strHTML.AppendLine("     <tbody>")
                     RowCnt = 0
-                    Dim dAppDate() As String, i As Integer
                     ' Only statuses V, A, P and C are listed. Rows with any other status are
                     ' skipped and do not raise RowCnt, so the empty message depends on this filter
                     ' too.
@@ -279,11 +277,11 @@ Partial Class PFAjaxRequest
                         Else
                             strHTML.AppendLine(HtmlText(dr("PatientName")) & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;vertical-align: super;padding-right: 10px;margin-left:10px'>" & HtmlText(dr("count")) & "</span></td>")
                         End If
-                        strFilterExp = ""
+                        strAge = ""
 
                         If Not IsDBNull(dr("PTN_YEARAGE")) Then
                             If dr("PTN_YEARAGE") > 0 Then
-                                strFilterExp = "<span style='color:orangered;'>" & dr("PTN_YEARAGE") & "</span>" & "Y "
+                                strAge = "<span style='color:orangered;'>" & dr("PTN_YEARAGE") & "</span>" & "Y "
                             End If
                         End If
 
@@ -292,16 +290,16 @@ Partial Class PFAjaxRequest
                         ' query.
                         If Not IsDBNull(dr("MONTHAGE")) Then
                             If dr("MONTHAGE") > 0 Then
-                                strFilterExp = strFilterExp & "<span style='color:orangered;'>" & dr("MONTHAGE") & "</span>" & "M "
+                                strAge = strAge & "<span style='color:orangered;'>" & dr("MONTHAGE") & "</span>" & "M "
                             End If
                         End If
 
                         If Not IsDBNull(dr("DAYAGE")) Then
                             If dr("DAYAGE") > 0 Then
-                                strFilterExp = strFilterExp & "<span style='color:orangered;'>" & dr("DAYAGE") & "</span>" & "D"
+                                strAge = strAge & "<span style='color:orangered;'>" & dr("DAYAGE") & "</span>" & "D"
                             End If
                         End If
-                        strHTML.AppendLine("<td>" & strFilterExp & " / " & GetGender(dr("PTC_SEX")) & "</td>")
+                        strHTML.AppendLine("<td>" & strAge & " / " & GetGender(dr("PTC_SEX")) & "</td>")
 
                         If Not IsDBNull(dr("DoctorName")) Then
                             strHTML.AppendLine("<td >" & "Dr. " & HtmlText(dr("DoctorName")) & "</td>")
@@ -342,19 +340,6 @@ Partial Class PFAjaxRequest
                                 strHTML.AppendLine("<td></td>")
                         End Select
 
-                        strFilterExp = ""
-                        dAppDate = dr("VSD_DATE").Split("-")
-                        If (dAppDate.Length > 0) Then
-                            For i = 0 To dAppDate.Length - 1
-                                If strFilterExp = "" Then
-                                    strFilterExp = dAppDate(i)
-                                Else
-                                    strFilterExp = strFilterExp & "," & dAppDate(i).Trim
-                                End If
-                            Next
-                        End If
-
-                        strPtLink = dr("PT_NO") & ",00," & strFilterExp
                         strHTML.AppendLine("<td style='text-align:left'><input type='button' style='font-weight: normal;left: 0px; '  class='Attach NewButton'   id='Attach' value='Feedback Entry' /></td>")
                         strPtLink = ""
                         ' Out-patient rows carry the opposite set to in-patient rows. The IP
@@ -427,36 +412,32 @@ Partial Class PFAjaxRequest
                         End If
                         strHTML.AppendLine(HtmlText(dr("PatientName")) & "</td>")
 
-                        strFilterExp = ""
+                        strAge = ""
                         If Not IsDBNull(dr("PTN_YEARAGE")) Then
                             If dr("PTN_YEARAGE") > 0 Then
-                                strFilterExp = "<span style='color:orangered;'>" & dr("PTN_YEARAGE") & "</span>" & "Y "
+                                strAge = "<span style='color:orangered;'>" & dr("PTN_YEARAGE") & "</span>" & "Y "
                             End If
                         End If
 
                         If Not IsDBNull(dr("PTN_MONTHAGE")) Then
                             If dr("PTN_MONTHAGE") > 0 Then
-                                strFilterExp = strFilterExp & "<span style='color:orangered;'>" & dr("PTN_MONTHAGE") & "</span>" & "M "
+                                strAge = strAge & "<span style='color:orangered;'>" & dr("PTN_MONTHAGE") & "</span>" & "M "
                             End If
                         End If
 
                         If Not IsDBNull(dr("PTN_DAYAGE")) Then
                             If dr("PTN_DAYAGE") > 0 Then
-                                strFilterExp = strFilterExp & "<span style='color:orangered;'>" & dr("PTN_DAYAGE") & "</span>" & "D"
+                                strAge = strAge & "<span style='color:orangered;'>" & dr("PTN_DAYAGE") & "</span>" & "D"
                             End If
                         End If
-                        strHTML.AppendLine("<td>" & strFilterExp & " / " & GetGender(dr("PTC_SEX")) & "</td>")
+                        strHTML.AppendLine("<td>" & strAge & " / " & GetGender(dr("PTC_SEX")) & "</td>")
 
                         strHTML.AppendLine("<td>" & HtmlText(dr("IP_NO")) & "</td>")
                         strHTML.AppendLine("<td></td>")
                         strHTML.AppendLine("<td>" & HtmlText(dr("BedNo")) & "</td>")
                         strHTML.AppendLine("<td>" & HtmlText(dr("RoomType")) & "</td>")
                         strHTML.AppendLine("<td>" & HtmlText(dr("AdmitDate")) & "</td>")
-                        strPtLink = ""
                         strHTML.AppendLine("<td></td>")
-                        strFilterExp = ""
-                        strPtLink = strPtLink & "data-ptno='" & dr("PT_NO") & "' "
-                        strPtLink = ""
                         strHTML.AppendLine("</tr>")
                     Next
                     If RowCnt = 0 Then
