@@ -295,7 +295,7 @@ Partial Public Class PFAjaxRequest
     End Sub
     Private Sub FB_GetOptionList(ByVal sWord As String)
 
-        Dim pfBell As New PatientFeedBackBLL
+        Dim pfBll As New PatientFeedBackBLL
         Dim dt As New DataTable
         Dim strList As New System.Text.StringBuilder
 
@@ -304,7 +304,7 @@ Partial Public Class PFAjaxRequest
             sSearchStr = " PFC_OPTION like '%" & sWord.ToUpper.Replace("'", "''") & "%'"
 
 
-            dt = pfBell.GetOptions(sSearchStr)
+            dt = pfBll.GetOptions(sSearchStr)
 
 
             If dt.Rows.Count > 0 And Not (IsNothing(dt)) Then

@@ -172,8 +172,7 @@ Partial Public Class PFAjaxRequest
         Session.Add("HoCode", MHCode)
         Session.Add("OpCounter", CNRCode)
         Session.Add("CounterName", counterName)
-        Dim sHospitalcode As String = MHCode
-        Return sHospitalcode
+        Return MHCode
     End Function
     Public Sub OP_SetBLBindCounter(ByVal MHCode As String)
         Dim objBAl As New Domain.OPAdvanceBLL
