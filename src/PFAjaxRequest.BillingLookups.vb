@@ -86,7 +86,7 @@ Partial Class PFAjaxRequest
             ' The hospital code is quoted like the search term, so a code containing an apostrophe
             ' still matches literally.
             Dim condtion As String = " (DOCTOR_MULTI.MH_CODE='" & Strings.Replace(hocode, "'", "''") & "')   and doctor.DOC_NAME like '%" & seachval.ToUpper().Replace("'", "''") & "%'"
-            dtOPBIll = oPPettyCashBll.GeDoctorList(condtion)
+            dtOPBIll = oPPettyCashBll.GetDoctorList(condtion)
             If dtOPBIll.Rows.Count > 0 Then
                 sbuser.AppendLine("<Ul>")
             End If

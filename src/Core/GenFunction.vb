@@ -36,8 +36,7 @@ Namespace Cylaza.Mediware.Core
 
         ''' <summary>Formats the time of a date value.</summary>
         Public Function GetLocalTime(ByVal value As Object, ByVal format As String) As String
-            If value Is Nothing OrElse IsDBNull(value) OrElse Convert.ToString(value) = "" Then Return ""
-            Return Convert.ToDateTime(value).ToString(format, System.Globalization.CultureInfo.InvariantCulture)
+            Return GetDateString(value, format)
         End Function
     End Class
 End Namespace
