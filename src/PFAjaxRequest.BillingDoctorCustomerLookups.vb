@@ -25,7 +25,7 @@ Partial Class PFAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each Row As DataRow In Rsdata.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrDoctor('" & JsArg(Row("DOC_NAME").ToString()) & "','" & JsArg(Row("DO_CODE").ToString()) & "');"">" & HighlightMatch(Row("DOC_NAME").ToString(), seachval) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrDoctor('" & JsArg(Row("DOC_NAME")) & "','" & JsArg(Row("DO_CODE")) & "');"">" & HighlightMatch(Row("DOC_NAME").ToString(), seachval) & "</a></li>")
             Next
             If Rsdata.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -48,7 +48,7 @@ Partial Class PFAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each Row As DataRow In Rsdata.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrCusomer('" & JsArg(Row("CUC_NAME").ToString()) & "','" & JsArg(Row("CU_CODE").ToString()) & "');"">" & HighlightMatch(Row("CUC_NAME").ToString(), seachval) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertcrCusomer('" & JsArg(Row("CUC_NAME")) & "','" & JsArg(Row("CU_CODE")) & "');"">" & HighlightMatch(Row("CUC_NAME").ToString(), seachval) & "</a></li>")
             Next
             If Rsdata.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
